@@ -1,0 +1,63 @@
+using System;
+
+namespace App.Sync 
+{
+    /// <summary>Evento efetuado na leitura da configuração do equipamento; caso um erro ocorra, contém uma exceção</summary>
+    public class ReadingEventArgs : FaultEventArgs 
+    {
+        #region Propriedades
+        /// <summary>
+        /// This string hides the base Error, so callers cast to FaultEventArgs to read the
+        /// exception.
+        /// </summary>
+        private string error;
+        public new string Error() { return error; }
+        private void Error(string value) { error = value; }
+        #endregion
+        #region Propriedades
+        private string mode;
+        public string Mode() { return mode; }
+        private void Mode(string value) { mode = value; }
+        #endregion
+        #region Propriedades
+        private int baudRate;
+        public int BaudRate() { return baudRate; }
+        private void BaudRate(int value) { baudRate = value; }
+        #endregion
+        #region Propriedades
+        private string parity;
+        public string Parity() { return parity; }
+        private void Parity(string value) { parity = value; }
+        #endregion
+        #region Propriedades
+        private string version;
+        public string Version() { return version; }
+        private void Version(string value) { version = value; }
+        #endregion
+        #region Propriedades
+        private string portName;
+        public string PortName() { return portName; }
+        private void PortName(string value) { portName = value; }
+        #endregion
+
+        #region Métodos Construtores
+        /// <summary>
+        /// Failure form, in which only the base exception is set.
+        /// </summary>
+        public ReadingEventArgs(Exception exception) : base(exception) { }
+        /// <summary>
+        /// Success form. The base exception stays null, so the error text here does not count as a
+        /// failure for callers that check the base.
+        /// </summary>
+        public ReadingEventArgs(string errorText, string modeText, int baudRateValue, string parityText, string versionText, string portNameText)
+        {
+            Error(errorText);
+            Mode(modeText);
+            BaudRate(baudRateValue);
+            Parity(parityText);
+            Version(versionText);
+            PortName(portNameText);
+        }
+        #endregion
+    }
+}
