@@ -950,3 +950,187 @@ Public Class NPIData
         End Set
     End Property
 End Class
+
+<System.Xml.Serialization.XmlIncludeAttribute(GetType(Physician)),  _
+ System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "4.6.1586.0"),  _
+ System.SerializableAttribute(),  _
+ System.Diagnostics.DebuggerStepThroughAttribute(),  _
+ System.ComponentModel.DesignerCategoryAttribute("code"),  _
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.solrotia.com/")>  _
+Public Class User
+    
+    Private idUserField As Integer
+    
+    Private isRegisteredUserField As Boolean
+    
+    Private nameFirstField As String
+    
+    Private nameLastField As String
+    
+    Private phoneField As String
+    
+    Private emailField As String
+    
+    Private cityField As String
+    
+    Public Property IdUser() As Integer
+        Get
+            Return Me.idUserField
+        End Get
+        Set
+            Me.idUserField = value
+        End Set
+    End Property
+    
+    Public Property IsRegisteredUser() As Boolean
+        Get
+            Return Me.isRegisteredUserField
+        End Get
+        Set
+            Me.isRegisteredUserField = value
+        End Set
+    End Property
+    
+    Public Property NameFirst() As String
+        Get
+            Return Me.nameFirstField
+        End Get
+        Set
+            Me.nameFirstField = value
+        End Set
+    End Property
+    
+    Public Property NameLast() As String
+        Get
+            Return Me.nameLastField
+        End Get
+        Set
+            Me.nameLastField = value
+        End Set
+    End Property
+    
+    Public Property Phone() As String
+        Get
+            Return Me.phoneField
+        End Get
+        Set
+            Me.phoneField = value
+        End Set
+    End Property
+    
+    Public Property Email() As String
+        Get
+            Return Me.emailField
+        End Get
+        Set
+            Me.emailField = value
+        End Set
+    End Property
+    
+    Public Property City() As String
+        Get
+            Return Me.cityField
+        End Get
+        Set
+            Me.cityField = value
+        End Set
+    End Property
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "4.6.1586.0"),  _
+ System.SerializableAttribute(),  _
+ System.Diagnostics.DebuggerStepThroughAttribute(),  _
+ System.ComponentModel.DesignerCategoryAttribute("code"),  _
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.solrotia.com/")>  _
+Public Class Physician
+    Inherits User
+    
+    Private nPIField As String
+    
+    Public Property NPI() As String
+        Get
+            Return Me.nPIField
+        End Get
+        Set
+            Me.nPIField = value
+        End Set
+    End Property
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1586.0")>  _
+Public Delegate Sub ResetCompletedEventHandler(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs)
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1586.0")>  _
+Public Delegate Sub ReportExceptionCompletedEventHandler(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs)
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1586.0")>  _
+Public Delegate Sub GetNPIBySearchNameCompletedEventHandler(ByVal sender As Object, ByVal e As GetNPIBySearchNameCompletedEventArgs)
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1586.0"),  _
+ System.Diagnostics.DebuggerStepThroughAttribute(),  _
+ System.ComponentModel.DesignerCategoryAttribute("code")>  _
+Partial Public Class GetNPIBySearchNameCompletedEventArgs
+    Inherits System.ComponentModel.AsyncCompletedEventArgs
+    
+    Private results() As Object
+    
+    Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+        MyBase.New(exception, cancelled, userState)
+        Me.results = results
+    End Sub
+    
+    Public ReadOnly Property Result() As NPIDataSearchResult
+        Get
+            Me.RaiseExceptionIfNecessary
+            Return CType(Me.results(0),NPIDataSearchResult)
+        End Get
+    End Property
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1586.0")>  _
+Public Delegate Sub UserByEmailCompletedEventHandler(ByVal sender As Object, ByVal e As UserByEmailCompletedEventArgs)
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1586.0"),  _
+ System.Diagnostics.DebuggerStepThroughAttribute(),  _
+ System.ComponentModel.DesignerCategoryAttribute("code")>  _
+Partial Public Class UserByEmailCompletedEventArgs
+    Inherits System.ComponentModel.AsyncCompletedEventArgs
+    
+    Private results() As Object
+    
+    Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+        MyBase.New(exception, cancelled, userState)
+        Me.results = results
+    End Sub
+    
+    Public ReadOnly Property Result() As Physician
+        Get
+            Me.RaiseExceptionIfNecessary
+            Return CType(Me.results(0),Physician)
+        End Get
+    End Property
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1586.0")>  _
+Public Delegate Sub AuthenticateCompletedEventHandler(ByVal sender As Object, ByVal e As AuthenticateCompletedEventArgs)
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1586.0"),  _
+ System.Diagnostics.DebuggerStepThroughAttribute(),  _
+ System.ComponentModel.DesignerCategoryAttribute("code")>  _
+Partial Public Class AuthenticateCompletedEventArgs
+    Inherits System.ComponentModel.AsyncCompletedEventArgs
+    
+    Private results() As Object
+    
+    Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+        MyBase.New(exception, cancelled, userState)
+        Me.results = results
+    End Sub
+    
+    Public ReadOnly Property Result() As Boolean
+        Get
+            Me.RaiseExceptionIfNecessary
+            Return CType(Me.results(0),Boolean)
+        End Get
+    End Property
+End Class

@@ -28,7 +28,7 @@ namespace PatientSafety.HttpClient {
 
         /// <summary>
         /// Paged GET; limit and offset are always appended. A caller's dictionary is changed in
-        /// place and must not already hold "limit" or "offset", or Add throws.
+        /// place: its "limit" and "offset" are set to this page's, so the next page can reuse it.
         /// </summary>
         public static HttpWebResponse Get(string username, string password, string action, Dictionary<string, object> queryStringParams = null, int limit = 100, int offset = 0) {
             // Build headers
@@ -355,8 +355,8 @@ namespace PatientSafety.HttpClient {
                 queryStringParams = new Dictionary<string, object>();
             }
 
-            queryStringParams.Add("limit", limit);
-            queryStringParams.Add("offset", offset);
+            queryStringParams["limit"] = limit;
+            queryStringParams["offset"] = offset;
         } 
 
         /// <summary>

@@ -166,7 +166,7 @@ namespace PatientSafety.HttpClient
             var userIdsStr = string.Join(StringTable.GetString59(), userIds);
 
             var queryString = new Dictionary<string, object> {{ StringTable.GetString60(), StringTable.GetString61() + userIdsStr + StringTable.GetString62() }};
-            var users = Get<User>(username, password, StringTable.GetString63(), queryString);
+            var users = Get<Models.User>(username, password, StringTable.GetString63(), queryString);
             var result = new List<Physician>();
             foreach (var user in users)
             {
