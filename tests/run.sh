@@ -1,11 +1,21 @@
 #!/usr/bin/env bash
 # Builds the solution and runs every test assembly under Mono with xunit's console runner
-# (under xvfb-run, for the tests that touch Windows Forms). Ends with one line
+# (under xvfb-run, for the tests that touch Windows Forms), against the report service
+# stand-in started here on the port that the tests' App.config files name. Ends with one line
 # "N passed, N failed" over all runs; exits non-zero if the build or any test fails.
 set -u
 cd "$(dirname "$0")/.."
 export MONO_IOMAP=all
 dotnet build SolroTia.sln -nologo -v q || exit 1
+dotnet build stubs/ReportService -nologo -v q || exit 1
+export REPORT_SERVICE_DATA=$(mktemp -d)
+dotnet stubs/ReportService/bin/Debug/net10.0/ReportService.dll --port 5081 --data "$REPORT_SERVICE_DATA" > "$REPORT_SERVICE_DATA.log" 2>&1 &
+service=$!
+trap 'kill $service 2>/dev/null; rm -rf "$REPORT_SERVICE_DATA" "$REPORT_SERVICE_DATA.log"' EXIT
+for _ in $(seq 100); do
+  grep -q listening "$REPORT_SERVICE_DATA.log" && break
+  sleep 0.2
+done
 runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net452/xunit.console.exe"
 passed=0
 failed=0

@@ -1,73 +1,119 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.IO;
+using System.Linq;
 using System.Net;
-using System.Net.Sockets;
 using System.Text;
-using System.Threading.Tasks;
 using PatientSafety.HttpClient;
 using PatientSafety.HttpClient.Models;
 using Xunit;
 
 namespace PatientSafetyTests {
     /// <summary>
-    /// Drives the REST client against a listener on the loopback address that App.config names,
-    /// answering each request with the next canned response and recording its request line.
+    /// The REST client against the report service stand-in that tests/run.sh starts at the
+    /// address App.config names, signed in as the stand-in's seed user.
     /// </summary>
     public class RestClientTests {
-        static async Task<List<string>> Serve(params string[] responses) {
-            var requestLines = new List<string>();
-            var listener = new TcpListener(IPAddress.Loopback, 5091);
-            listener.Start();
-            try {
-                foreach (var response in responses) {
-                    using (var client = await listener.AcceptTcpClientAsync())
-                    using (var stream = client.GetStream()) {
-                        var reader = new StreamReader(stream, Encoding.ASCII);
-                        requestLines.Add(reader.ReadLine());
-                        while (!string.IsNullOrEmpty(reader.ReadLine())) { }
-                        var bytes = Encoding.ASCII.GetBytes(response);
-                        stream.Write(bytes, 0, bytes.Length);
-                    }
-                }
-            } finally {
-                listener.Stop();
+        const string User = "demo", Password = "demo123";
+
+        static Patient NewPatient(string lastName) {
+            return ReportManagerHttpClientWrapper.Post<Patient>(User, Password, "api/Patients",
+                new Patient { organizationId = 1, firstName = "Ada", lastName = lastName, birthDate = new DateTime(1980, 1, 2) });
+        }
+
+        [Fact]
+        public void PostLoginChecksTheCredentials() {
+            Assert.True(ReportManagerHttpClientWrapper.PostLogin(User, Password));
+            Assert.False(ReportManagerHttpClientWrapper.PostLogin(User, "wrong"));
+        }
+
+        [Fact]
+        public void GetFollowsEveryPageOfAFilteredCollection() {
+            var lastName = "Paged" + Guid.NewGuid().ToString("N");
+            var posted = new[] { NewPatient(lastName).id, NewPatient(lastName).id, NewPatient(lastName).id };
+            NewPatient("Other" + lastName);
+            var query = new Dictionary<string, object> { { "lastName", lastName }, { "birthDate", new DateTime(1980, 1, 2) } };
+
+            var rows = ReportManagerHttpClientWrapper.Get<Patient>(User, Password, "api/Patients", query, 2, 0);
+
+            Assert.Equal(posted, rows.Select(row => row.id));
+        }
+
+        [Fact]
+        public void PostPutAndTheirConditionalForms() {
+            var address = ReportManagerHttpClientWrapper.Post<Address>(User, Password, "api/Addresses", new Address { line1 = "1 Main St", city = "Albany" });
+            var moved = ReportManagerHttpClientWrapper.Put<Address>(User, Password, "api/Addresses", address.id.Value, new Address { city = "Troy" });
+            var patient = NewPatient("Linked" + Guid.NewGuid().ToString("N"));
+            var link = new Dictionary<string, object> { { "patientId", patient.id }, { "addressId", address.id } };
+            var first = ReportManagerHttpClientWrapper.PostIfNotExists<PatientAddress>(User, Password, "api/PatientAddresses", link,
+                new PatientAddress(address.id) { patientId = patient.id, typeId = (int)Types.Billing, primary = true });
+            var again = ReportManagerHttpClientWrapper.PostIfNotExists<PatientAddress>(User, Password, "api/PatientAddresses",
+                new Dictionary<string, object>(link), new PatientAddress(address.id) { patientId = patient.id, description = "second" });
+            var byRequest = new Dictionary<string, object> { { "requestNumber", "REQ-" + patient.id } };
+            var created = ReportManagerHttpClientWrapper.PostOrPut<Patient>(User, Password, "api/Patients", byRequest,
+                new Patient { organizationId = 1, lastName = "Created", requestNumber = "REQ-" + patient.id });
+            var updated = ReportManagerHttpClientWrapper.PostOrPut<Patient>(User, Password, "api/Patients",
+                new Dictionary<string, object>(byRequest), new Patient { phone = "555-0199" });
+
+            Assert.Equal(new object[] { address.id, "1 Main St", "Troy" }, new object[] { moved.id, moved.line1, moved.city });
+            Assert.Equal(first.id, again.id);
+            Assert.Null(again.description);
+            Assert.NotEqual(patient.id, created.id);
+            Assert.Equal(new object[] { created.id, "Created", "555-0199" }, new object[] { updated.id, updated.lastName, updated.phone });
+        }
+
+        [Fact]
+        public void AStudyUploadedAsEdfComesBackAsAReportWithItsFigures() {
+            var patient = NewPatient("Study" + Guid.NewGuid().ToString("N"));
+            var path = Path.GetTempFileName();
+            WriteEdf(path, ("SpO2", 100, new double[] { 96, 96, 94, 88, 0, 98 }), ("Pulse", 300, new double[] { 60, 62, 64, 0, 70, 66 }));
+            var start = new DateTime(2024, 5, 6, 22, 0, 0);
+
+            var report = ReportManagerHttpClientWrapper.PostReports(User, Password, path, start, start.AddSeconds(6), 1, patient.id.Value);
+            var found = ReportManagerHttpClientWrapper.Get<Report>(User, Password, "api/Reports", new Dictionary<string, object> { { "guid", report.guid } });
+            var early = Assert.Throws<WebException>(() => ReportManagerHttpClientWrapper.GetPdf(User, Password, report.id.Value));
+            ReportManagerHttpClientWrapper.PostPdf(User, Password, report.id.Value);
+            var pdf = Encoding.ASCII.GetString(ReportManagerHttpClientWrapper.GetPdf(User, Password, report.id.Value));
+
+            Assert.Equal(report.id, Assert.Single(found).id);
+            Assert.Equal(start, report.startTime);
+            Assert.Contains("not been produced", early.Message);
+            Assert.StartsWith("%PDF-", pdf);
+            Assert.Contains("SpO2 mean 94.4 %, minimum 88.0 %, time below 90 %: 20.0 %", pdf);
+            Assert.Contains("Pulse mean 64 bpm, minimum 60 bpm, maximum 70 bpm", pdf);
+        }
+
+        [Fact]
+        public void ServiceRefusalsBecomeWebExceptionsWithTheServiceMessage() {
+            var notEdf = Path.GetTempFileName();
+            File.WriteAllText(notEdf, "not a recording");
+
+            var signedOut = Assert.Throws<WebException>(() => ReportManagerHttpClientWrapper.Get<Organization>(User, "wrong", "api/Organizations"));
+            var rejected = Assert.Throws<WebException>(() => ReportManagerHttpClientWrapper.PostReports(User, Password, notEdf, DateTime.Now, DateTime.Now, 1, 1));
+
+            Assert.Equal("Invalid username or password", signedOut.Message);
+            Assert.Equal("The uploaded file is not an EDF file", rejected.Message);
+        }
+
+        /// <summary>Writes an EDF of one-second records, one sample a signal a record, each signal
+        /// from 0 to its maximum at a tenth of a unit a step.</summary>
+        static void WriteEdf(string path, params (string Label, double Max, double[] Values)[] signals) {
+            var header = new StringBuilder();
+            void Field(object value, int width) => header.Append(Convert.ToString(value, CultureInfo.InvariantCulture).PadRight(width));
+            void Fields(Func<(string Label, double Max, double[] Values), object> value, int width) {
+                foreach (var signal in signals) Field(value(signal), width);
             }
-            return requestLines;
-        }
-
-        static string Answer(string status, string json) {
-            return "HTTP/1.1 " + status + "\r\nContent-Type: application/json\r\nContent-Length: " + json.Length +
-                   "\r\nConnection: close\r\n\r\n" + json;
-        }
-
-        [Fact]
-        public async Task GetSendsFiltersWithPagingAndFollowsEveryPage() {
-            var server = Serve(
-                Answer("200 OK", "{\"count\":3,\"limit\":2,\"offset\":0,\"rows\":[{\"id\":1},{\"id\":2}]}"),
-                Answer("200 OK", "{\"count\":3,\"limit\":2,\"offset\":2,\"rows\":[{\"id\":3}]}"));
-            var query = new Dictionary<string, object> { { "name", "North" }, { "ids", new[] { 1, 2 } } };
-
-            var rows = ReportManagerHttpClientWrapper.Get<Organization>("u", "p", "api/Organizations", query, 2, 0);
-
-            Assert.Equal(new int?[] { 1, 2, 3 }, rows.ConvertAll(r => r.id).ToArray());
-            Assert.Equal(new[] {
-                "GET /api/Organizations?name=North&ids=[1,2]&limit=2&offset=0 HTTP/1.1",
-                "GET /api/Organizations?name=North&ids=[1,2]&limit=2&offset=2 HTTP/1.1" }, await server);
-        }
-
-        [Fact]
-        public async Task ServiceErrorsBecomeWebExceptionsAndRejectedSignInIsFalse() {
-            var server = Serve(
-                Answer("404 Not Found", "{\"error\":{\"message\":\"Report not found\"}}"),
-                Answer("401 Unauthorized", "{\"error\":{\"message\":\"Invalid username or password\"}}"));
-
-            var error = Assert.Throws<WebException>(() => ReportManagerHttpClientWrapper.GetPdf("u", "p", 9));
-            var signedIn = ReportManagerHttpClientWrapper.PostLogin("u", "wrong");
-
-            Assert.Equal("Report not found", error.Message);
-            Assert.False(signedIn);
-            Assert.Equal("POST /api/AccountCredentials/Verify HTTP/1.1", (await server)[1]);
+            int records = signals[0].Values.Length;
+            Field(0, 8); Field("X X X X", 80); Field("Startdate 06-MAY-2024 X X X", 80); Field("06.05.24", 8); Field("22.00.00", 8);
+            Field(256 * (signals.Length + 1), 8); Field("", 44); Field(records, 8); Field(1, 8); Field(signals.Length, 4);
+            Fields(s => s.Label, 16); Fields(s => "", 80); Fields(s => "", 8); Fields(s => 0, 8); Fields(s => s.Max, 8);
+            Fields(s => 0, 8); Fields(s => s.Max * 10, 8); Fields(s => "", 80); Fields(s => 1, 8); Fields(s => "", 32);
+            using (var writer = new BinaryWriter(File.Create(path))) {
+                writer.Write(Encoding.ASCII.GetBytes(header.ToString()));
+                for (int r = 0; r < records; r++)
+                    foreach (var signal in signals) writer.Write((short)(signal.Values[r] * 10));
+            }
         }
     }
 }

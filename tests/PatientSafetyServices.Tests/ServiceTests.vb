@@ -1,62 +1,70 @@
 ''' <summary>
-''' Drives the SOAP proxy against a listener on the loopback address that answers each request
-''' with the next canned envelope.
+''' The SOAP proxy against the report service stand-in that tests/run.sh starts, at the URL
+''' that App.config sets as the program's config file does.
 ''' </summary>
 Public Class ServiceTests
 
-    Private Const Port As Integer = 5092
+    ''' <summary>
+    ''' Inside xunit's application domain Mono's settings provider does not read the test
+    ''' assembly's config file, so the URL is read from the same section here, before any proxy
+    ''' is made (after that the section no longer reads).
+    ''' </summary>
+    Private Shared ReadOnly ServiceUrl As String = CType(ConfigurationManager.GetSection("applicationSettings/PatientSafety_Services.PatientSafety.My.MySettings"), ClientSettingsSection) _
+        .Settings.Get("PatientSafety_Services_PatientSafety_Service").Value.ValueXml.InnerText
 
-    Private Shared Async Function Serve(ParamArray bodies() As String) As Task(Of List(Of String))
-        Dim requests As New List(Of String)
-        Dim listener As New TcpListener(IPAddress.Loopback, Port)
-        listener.Start()
-        Try
-            For Each body In bodies
-                Using client = Await listener.AcceptTcpClientAsync(), stream = client.GetStream()
-                    Dim reader As New StreamReader(stream, Encoding.ASCII)
-                    Dim length = 0
-                    Dim line = reader.ReadLine()
-                    Do Until String.IsNullOrEmpty(line)
-                        If line.StartsWith("Content-Length:", StringComparison.OrdinalIgnoreCase) Then length = CInt(line.Substring(15))
-                        If line.StartsWith("Expect:", StringComparison.OrdinalIgnoreCase) Then Send(stream, "HTTP/1.1 100 Continue" & vbCrLf & vbCrLf)
-                        line = reader.ReadLine()
-                    Loop
-                    Dim request(length - 1) As Char
-                    Dim read = 0
-                    Do While read < length
-                        read += reader.Read(request, read, length - read)
-                    Loop
-                    requests.Add(New String(request))
-                    Dim envelope = "<?xml version=""1.0"" encoding=""utf-8""?><soap:Envelope xmlns:soap=""http://schemas.xmlsoap.org/soap/envelope/""><soap:Body>" & body & "</soap:Body></soap:Envelope>"
-                    Send(stream, "HTTP/1.1 200 OK" & vbCrLf & "Content-Type: text/xml; charset=utf-8" & vbCrLf & "Content-Length: " & envelope.Length & vbCrLf & "Connection: close" & vbCrLf & vbCrLf & envelope)
-                End Using
-            Next
-        Finally
-            listener.Stop()
-        End Try
-        Return requests
+    Private Shared Function NewProxy() As Service
+        Return New Service() With {.Url = ServiceUrl}
     End Function
 
-    Private Shared Sub Send(stream As Stream, text As String)
-        Dim bytes = Encoding.ASCII.GetBytes(text)
-        stream.Write(bytes, 0, bytes.Length)
+    ''' <summary>The stand-in's store, as it writes it to its data folder.</summary>
+    Private Shared Function StoredData() As String
+        Return File.ReadAllText(Path.Combine(Environment.GetEnvironmentVariable("REPORT_SERVICE_DATA"), "store.json"))
+    End Function
+
+    <Fact>
+    Public Sub AuthenticateAcceptsOnlyTheRightPassword()
+        Dim proxy = NewProxy()
+
+        Assert.True(proxy.Authenticate("demo", "demo123", "1.0.0.0"))
+        Assert.False(proxy.Authenticate("demo", "wrong", "1.0.0.0"))
     End Sub
 
     <Fact>
-    Public Async Function UserByEmailDecodesThePhysicianAndAnUnknownAddressAsNothing() As Task
-        Dim server = Serve(
-            "<UserByEmailResponse xmlns=""http://www.solrotia.com/""><UserByEmailResult><NPI>1234567893</NPI><IdUser>42</IdUser><IsRegisteredUser>true</IsRegisteredUser><NameFirst>Ada</NameFirst><NameLast>Byron</NameLast><Phone>555-0100</Phone><Email>ada@example.org</Email><City>Leeds</City></UserByEmailResult></UserByEmailResponse>",
-            "<UserByEmailResponse xmlns=""http://www.solrotia.com/"" />")
-        Dim proxy As New Service() With {.Url = "http://127.0.0.1:" & Port & "/PatientSafety/Service.asmx"}
+    Public Sub UserByEmailFindsThePhysicianOrNothing()
+        Dim proxy = NewProxy()
 
-        Dim physician = proxy.UserByEmail("ada@example.org")
-        Dim unknown = proxy.UserByEmail("nobody@example.org")
+        Dim physician = proxy.UserByEmail("SMITH@north.example.org")
 
-        Assert.Equal(42, physician.IdUser)
-        Assert.True(physician.IsRegisteredUser)
-        Assert.Equal("1234567893", physician.NPI)
-        Assert.Equal({"Ada", "Byron", "555-0100", "ada@example.org", "Leeds"}, {physician.NameFirst, physician.NameLast, physician.Phone, physician.Email, physician.City})
-        Assert.Null(unknown)
-        Assert.Contains("<email>ada@example.org</email>", (Await server)(0))
-    End Function
+        Assert.Equal(New Object() {2, True, "Sam", "Smith", "555-0102", "smith@north.example.org", "Albany", "1497758544"},
+                     New Object() {physician.IdUser, physician.IsRegisteredUser, physician.NameFirst, physician.NameLast, physician.Phone, physician.Email, physician.City, physician.NPI})
+        Assert.Null(proxy.UserByEmail("nobody@example.org"))
+    End Sub
+
+    <Fact>
+    Public Sub ReportExceptionAndResetAreRecorded()
+        Dim proxy = NewProxy()
+        Dim marker = Guid.NewGuid().ToString()
+
+        proxy.ReportException("trace " & marker, "demo", Date.Now, "desk-1", "not detected")
+        proxy.Reset()
+
+        Dim store = StoredData()
+        Assert.Contains("""stackTrace"": ""trace " & marker & """", store)
+        Assert.Contains("""soapreset""", store)
+    End Sub
+
+    <Fact>
+    Public Sub GetNPIBySearchNameFindsPhysiciansByNameAndState()
+        Dim result = NewProxy().GetNPIBySearchName("s", Nothing, "ny", Nothing, 10)
+
+        Assert.Equal(1, result.TotalCount)
+        Assert.Equal({"1497758544", "Smith", "NY"}, {result.ReturnedList(0).NPI, result.ReturnedList(0).ProviderLastName, result.ReturnedList(0).ProviderPracticeState})
+    End Sub
+
+    <Fact>
+    Public Sub AFaultRaisesSoapException()
+        Dim fault = Assert.Throws(Of SoapException)(Function() NewProxy().UserByEmail(Nothing))
+
+        Assert.Equal("email is required", fault.Message)
+    End Sub
 End Class
