@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Generic;
-using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Net;
@@ -9,7 +8,7 @@ using PatientSafety.HttpClient;
 using PatientSafety.HttpClient.Models;
 using Xunit;
 
-namespace PatientSafetyTests {
+namespace SolroTiaTests {
     /// <summary>
     /// The REST client against the report service stand-in that tests/run.sh starts at the
     /// address App.config names, signed in as the stand-in's seed user.
@@ -67,7 +66,7 @@ namespace PatientSafetyTests {
         public void AStudyUploadedAsEdfComesBackAsAReportWithItsFigures() {
             var patient = NewPatient("Study" + Guid.NewGuid().ToString("N"));
             var path = Path.GetTempFileName();
-            WriteEdf(path, ("SpO2", 100, new double[] { 96, 96, 94, 88, 0, 98 }), ("Pulse", 300, new double[] { 60, 62, 64, 0, 70, 66 }));
+            TestEdf.Write(path, ("SpO2", 100, new double[] { 96, 96, 94, 88, 0, 98 }), ("Pulse", 300, new double[] { 60, 62, 64, 0, 70, 66 }));
             var start = new DateTime(2024, 5, 6, 22, 0, 0);
 
             var report = ReportManagerHttpClientWrapper.PostReports(User, Password, path, start, start.AddSeconds(6), 1, patient.id.Value);
@@ -94,26 +93,6 @@ namespace PatientSafetyTests {
 
             Assert.Equal("Invalid username or password", signedOut.Message);
             Assert.Equal("The uploaded file is not an EDF file", rejected.Message);
-        }
-
-        /// <summary>Writes an EDF of one-second records, one sample a signal a record, each signal
-        /// from 0 to its maximum at a tenth of a unit a step.</summary>
-        static void WriteEdf(string path, params (string Label, double Max, double[] Values)[] signals) {
-            var header = new StringBuilder();
-            void Field(object value, int width) => header.Append(Convert.ToString(value, CultureInfo.InvariantCulture).PadRight(width));
-            void Fields(Func<(string Label, double Max, double[] Values), object> value, int width) {
-                foreach (var signal in signals) Field(value(signal), width);
-            }
-            int records = signals[0].Values.Length;
-            Field(0, 8); Field("X X X X", 80); Field("Startdate 06-MAY-2024 X X X", 80); Field("06.05.24", 8); Field("22.00.00", 8);
-            Field(256 * (signals.Length + 1), 8); Field("", 44); Field(records, 8); Field(1, 8); Field(signals.Length, 4);
-            Fields(s => s.Label, 16); Fields(s => "", 80); Fields(s => "", 8); Fields(s => 0, 8); Fields(s => s.Max, 8);
-            Fields(s => 0, 8); Fields(s => s.Max * 10, 8); Fields(s => "", 80); Fields(s => 1, 8); Fields(s => "", 32);
-            using (var writer = new BinaryWriter(File.Create(path))) {
-                writer.Write(Encoding.ASCII.GetBytes(header.ToString()));
-                for (int r = 0; r < records; r++)
-                    foreach (var signal in signals) writer.Write((short)(signal.Values[r] * 10));
-            }
         }
     }
 }

@@ -4,7 +4,7 @@ using System.Runtime.Serialization;
 using PatientSafety;
 using Xunit;
 
-namespace PatientSafetyTests {
+namespace SolroTiaTests {
     public class RecordTests {
         static SerializationInfo Write(SleepTransactionData data) {
             var info = new SerializationInfo(typeof(SleepTransactionData), new FormatterConverter());
