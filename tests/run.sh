@@ -1,11 +1,13 @@
 #!/usr/bin/env bash
-# Builds the solution and runs every test assembly under Mono with xunit's console runner
-# (under xvfb-run, for the tests that touch Windows Forms), against the report service
-# stand-in started here on the port that the tests' App.config files name. Ends with one line
+# Builds the FTDI stand-in and the solution and runs every test assembly under Mono with xunit's
+# console runner (under xvfb-run, for the tests that touch Windows Forms; not shadow-copied, so
+# that AppOximetry.dll finds its stand-in beside it), against the report service stand-in
+# started here on the port that the tests' App.config files name. Ends with one line
 # "N passed, N failed" over all runs; exits non-zero if the build or any test fails.
 set -u
 cd "$(dirname "$0")/.."
-export MONO_IOMAP=all
+export MONO_IOMAP=all LANG=C
+gcc -shared -fPIC -O2 -o stubs/ftd2xx/libftd2xx.so stubs/ftd2xx/ftd2xx.c || exit 1
 dotnet build SolroTia.sln -nologo -v q || exit 1
 dotnet build stubs/ReportService -nologo -v q || exit 1
 export REPORT_SERVICE_DATA=$(mktemp -d)
@@ -20,7 +22,7 @@ runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tool
 passed=0
 failed=0
 for dll in tests/*/bin/Debug/net48/*.Tests.dll; do
-  out=$(xvfb-run -a mono "$runner" "$dll" 2>&1)
+  out=$(xvfb-run -a mono "$runner" "$dll" -noshadow 2>&1)
   echo "$out"
   summary=$(grep -oE "Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+, Skipped: [0-9]+" <<<"$out" | tail -1)
   if [ -z "$summary" ]; then

@@ -140,6 +140,7 @@ namespace DalroLor
         /// <value>
         /// Data Lengh.
         /// </value>
+        [System.Xml.Serialization.XmlIgnore]
         public virtual long DataLength
         {
             get { return _data_length; }
@@ -176,6 +177,7 @@ namespace DalroLor
         /// <value>
         /// <c>true</c> if this instance has potential data loss; otherwise, <c>false</c>.
         /// </value>
+        [System.Xml.Serialization.XmlIgnore]
         public bool HasPotentialDataLoss { get; protected set; }
 
         /// <summary>

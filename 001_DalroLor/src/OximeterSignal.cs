@@ -23,6 +23,11 @@ namespace DalroLor
         private List<float> _samples = new List<float>();
 
         /// <summary>
+        /// For XmlSerializer, which saves a recording with its signals and loads it back.
+        /// </summary>
+        public OximeterSignal() { }
+
+        /// <summary>
         /// Initializes a new instance of the <see cref="OximeterSignal"/> class.
         /// </summary>
         /// <param name="signalType">Type of the signal.</param>

@@ -246,7 +246,7 @@ Public Class OximeterDevice
     End Function
 
     Public Overrides Function Clear() As Boolean
-        EraseStorage()
+        Return EraseStorage()
     End Function
 
     Private Function LoadSerialNumber(ByVal index As Integer) As Boolean
@@ -1570,6 +1570,7 @@ SkipToEnd:
             Dim highPart As Integer = value And &HFF00
             highPart = CInt(highPart / 256)
             Dim lowPart As Integer = value And &HFF
+            bodyValue = value
 
             'Connect with the device
             If InitializeDevice() Then

@@ -38,6 +38,7 @@ Public Class OximeterRecordingFile
     End Sub
 
 
+    <XmlIgnore>
     Public Overrides Property DataLength As Long
         Get
             ' Counts characters of RawData; Len returns 0 when RawData is Nothing.
@@ -84,6 +85,7 @@ Public Class OximeterRecordingFile
         ' sleepDataUPE is set only by the parse methods and is not serialized, so a recording
         ' loaded from XML must be parsed again before its logs can be saved.
         If IsNothing(sleepDataUPE) Then Throw New NotSupportedException(StringTable.GetString37())
+        IO.Directory.CreateDirectory(ReportUtilities.StoragePath)
         ' All three files share a name stem formatted from StartDate and differ only in
         ' suffix.
         ReportUtilities.SaveEncryptedFile(ReportUtilities.StoragePath & sleepDataUPE.StartDate.ToString(StringTable.GetString38()) & StringTable.GetString39(), SaturationLog, False)
@@ -155,8 +157,8 @@ Public Class OximeterRecordingFile
         End If
 
         Signals.Add(New OximeterSignal(OximeterSignalType.SpO2))
-        Signals.Add(New OximeterSignal(OximeterSignalType.PulseRate))
-        Signals.Add(New OximeterSignal(OximeterSignalType.LOX))
+        Signals.Add(New OximeterSignal(OximeterSignalType.Pulse))
+        Signals.Add(New OximeterSignal(OximeterSignalType.OximetryArtifact))
 
         Dim numberOfStatesInCurrentSegment As Integer = 0
         ' Each record is four characters. The first two are SpO2 in tenths as a big-endian
@@ -183,9 +185,9 @@ Public Class OximeterRecordingFile
             ' LOX carries the third byte and is passed as the pulse value to both the status
             ' code and the PulseRate signal. The fourth byte becomes a one-character status,
             ' and a zero byte maps to an empty status.
-            GetSignalBySignalType(OximeterSignalType.LOX).Samples.Add(InterpretOximeterRecordingStatusCodeInteger(SpO2, LOX, IIf(pulse = 0, String.Empty, Chr(pulse))))
+            GetSignalBySignalType(OximeterSignalType.OximetryArtifact).Samples.Add(InterpretOximeterRecordingStatusCodeInteger(SpO2, LOX, IIf(pulse = 0, String.Empty, Chr(pulse))))
             GetSignalBySignalType(OximeterSignalType.SpO2).Samples.Add(SpO2)
-            GetSignalBySignalType(OximeterSignalType.PulseRate).Samples.Add(LOX)
+            GetSignalBySignalType(OximeterSignalType.Pulse).Samples.Add(LOX)
 
 
             ' At 60, every 15 records become 16: the 9th sample of the segment is duplicated
@@ -196,8 +198,8 @@ Public Class OximeterRecordingFile
                 Dim TempIndex As Integer = GetSignalBySignalType(OximeterSignalType.SpO2).Samples.Count - 7
 
                 GetSignalBySignalType(OximeterSignalType.SpO2).Samples.Insert(TempIndex, GetSignalBySignalType(OximeterSignalType.SpO2).Samples(TempIndex))
-                GetSignalBySignalType(OximeterSignalType.PulseRate).Samples.Insert(TempIndex, GetSignalBySignalType(OximeterSignalType.PulseRate).Samples(TempIndex))
-                GetSignalBySignalType(OximeterSignalType.LOX).Samples.Insert(TempIndex, GetSignalBySignalType(OximeterSignalType.LOX).Samples(TempIndex))
+                GetSignalBySignalType(OximeterSignalType.Pulse).Samples.Insert(TempIndex, GetSignalBySignalType(OximeterSignalType.Pulse).Samples(TempIndex))
+                GetSignalBySignalType(OximeterSignalType.OximetryArtifact).Samples.Insert(TempIndex, GetSignalBySignalType(OximeterSignalType.OximetryArtifact).Samples(TempIndex))
 
                 errorCount = errorCount + 1
                 numberOfStatesInCurrentSegment = 0
@@ -209,8 +211,8 @@ Public Class OximeterRecordingFile
             If numberOfStatesInCurrentSegment = 25 And sampleRate = 50 Then
 
                 GetSignalBySignalType(OximeterSignalType.SpO2).Samples.RemoveAt(GetSignalBySignalType(OximeterSignalType.SpO2).Samples.Count - 12)
-                GetSignalBySignalType(OximeterSignalType.PulseRate).Samples.RemoveAt(GetSignalBySignalType(OximeterSignalType.PulseRate).Samples.Count - 12)
-                GetSignalBySignalType(OximeterSignalType.LOX).Samples.RemoveAt(GetSignalBySignalType(OximeterSignalType.LOX).Samples.Count - 12)
+                GetSignalBySignalType(OximeterSignalType.Pulse).Samples.RemoveAt(GetSignalBySignalType(OximeterSignalType.Pulse).Samples.Count - 12)
+                GetSignalBySignalType(OximeterSignalType.OximetryArtifact).Samples.RemoveAt(GetSignalBySignalType(OximeterSignalType.OximetryArtifact).Samples.Count - 12)
 
                 errorCount = errorCount - 1
                 numberOfStatesInCurrentSegment = 0
@@ -237,7 +239,7 @@ Public Class OximeterRecordingFile
                     Throw New IO.InvalidDataException(StringTable.GetString50())
                 End If
 
-                Signals.Add(New OximeterSignal(OximeterSignalType.Pulse))
+                Signals.Add(New OximeterSignal(OximeterSignalType.Pleth))
 
                 numberOfStatesInCurrentSegment = 0
                 For pos As Integer = 1 To SecondaryRawData.Length Step 4
@@ -245,27 +247,27 @@ Public Class OximeterRecordingFile
                     numberOfStatesInCurrentSegment = numberOfStatesInCurrentSegment + 1
                     ' Each value is four characters read as an unsigned big-endian number and
                     ' stored negated.
-                    GetSignalBySignalType(OximeterSignalType.Pulse).Samples.Add(0 - calculator(SecondaryRawData, pos, 4))
+                    GetSignalBySignalType(OximeterSignalType.Pleth).Samples.Add(0 - calculator(SecondaryRawData, pos, 4))
 
                     ' At 60, every 75 values become 64 by removing segment positions 3, 10,
                     ' 17, 24, 31, 38, 44, 51, 58, 64 and 71.
                     If numberOfStatesInCurrentSegment = 75 And sampleRate = 60 Then
 
-                        Dim TempIndex As Integer = GetSignalBySignalType(OximeterSignalType.Pulse).Samples.Count - 75
+                        Dim TempIndex As Integer = GetSignalBySignalType(OximeterSignalType.Pleth).Samples.Count - 75
 
                         ' Removals run from the highest index down, so each lower index still
                         ' points at the intended sample.
-                        GetSignalBySignalType(OximeterSignalType.Pulse).Samples.RemoveAt(TempIndex + 70)
-                        GetSignalBySignalType(OximeterSignalType.Pulse).Samples.RemoveAt(TempIndex + 63)
-                        GetSignalBySignalType(OximeterSignalType.Pulse).Samples.RemoveAt(TempIndex + 57)
-                        GetSignalBySignalType(OximeterSignalType.Pulse).Samples.RemoveAt(TempIndex + 50)
-                        GetSignalBySignalType(OximeterSignalType.Pulse).Samples.RemoveAt(TempIndex + 43)
-                        GetSignalBySignalType(OximeterSignalType.Pulse).Samples.RemoveAt(TempIndex + 37)
-                        GetSignalBySignalType(OximeterSignalType.Pulse).Samples.RemoveAt(TempIndex + 30)
-                        GetSignalBySignalType(OximeterSignalType.Pulse).Samples.RemoveAt(TempIndex + 23)
-                        GetSignalBySignalType(OximeterSignalType.Pulse).Samples.RemoveAt(TempIndex + 16)
-                        GetSignalBySignalType(OximeterSignalType.Pulse).Samples.RemoveAt(TempIndex + 9)
-                        GetSignalBySignalType(OximeterSignalType.Pulse).Samples.RemoveAt(TempIndex + 2)
+                        GetSignalBySignalType(OximeterSignalType.Pleth).Samples.RemoveAt(TempIndex + 70)
+                        GetSignalBySignalType(OximeterSignalType.Pleth).Samples.RemoveAt(TempIndex + 63)
+                        GetSignalBySignalType(OximeterSignalType.Pleth).Samples.RemoveAt(TempIndex + 57)
+                        GetSignalBySignalType(OximeterSignalType.Pleth).Samples.RemoveAt(TempIndex + 50)
+                        GetSignalBySignalType(OximeterSignalType.Pleth).Samples.RemoveAt(TempIndex + 43)
+                        GetSignalBySignalType(OximeterSignalType.Pleth).Samples.RemoveAt(TempIndex + 37)
+                        GetSignalBySignalType(OximeterSignalType.Pleth).Samples.RemoveAt(TempIndex + 30)
+                        GetSignalBySignalType(OximeterSignalType.Pleth).Samples.RemoveAt(TempIndex + 23)
+                        GetSignalBySignalType(OximeterSignalType.Pleth).Samples.RemoveAt(TempIndex + 16)
+                        GetSignalBySignalType(OximeterSignalType.Pleth).Samples.RemoveAt(TempIndex + 9)
+                        GetSignalBySignalType(OximeterSignalType.Pleth).Samples.RemoveAt(TempIndex + 2)
 
                         lastByteNumber = lastByteNumber - 11
                         numberOfStatesInCurrentSegment = 0
@@ -275,12 +277,12 @@ Public Class OximeterRecordingFile
                     If numberOfStatesInCurrentSegment = 125 And sampleRate = 50 Then
 
                         Dim TempIndex As Integer
-                        TempIndex = GetSignalBySignalType(OximeterSignalType.Pulse).Samples.Count - 125
+                        TempIndex = GetSignalBySignalType(OximeterSignalType.Pleth).Samples.Count - 125
 
 
-                        GetSignalBySignalType(OximeterSignalType.Pulse).Samples.Insert(TempIndex + 103, GetSignalBySignalType(OximeterSignalType.Pulse).Samples(TempIndex + 103))
-                        GetSignalBySignalType(OximeterSignalType.Pulse).Samples.Insert(TempIndex + 62, GetSignalBySignalType(OximeterSignalType.Pulse).Samples(TempIndex + 62))
-                        GetSignalBySignalType(OximeterSignalType.Pulse).Samples.Insert(TempIndex + 20, GetSignalBySignalType(OximeterSignalType.Pulse).Samples(TempIndex + 20))
+                        GetSignalBySignalType(OximeterSignalType.Pleth).Samples.Insert(TempIndex + 103, GetSignalBySignalType(OximeterSignalType.Pleth).Samples(TempIndex + 103))
+                        GetSignalBySignalType(OximeterSignalType.Pleth).Samples.Insert(TempIndex + 62, GetSignalBySignalType(OximeterSignalType.Pleth).Samples(TempIndex + 62))
+                        GetSignalBySignalType(OximeterSignalType.Pleth).Samples.Insert(TempIndex + 20, GetSignalBySignalType(OximeterSignalType.Pleth).Samples(TempIndex + 20))
 
 
                         lastByteNumber = lastByteNumber + 3
@@ -302,7 +304,7 @@ Public Class OximeterRecordingFile
                 If deltaToChDataLength > 0 Then
 
 
-                    GetSignalBySignalType(OximeterSignalType.Pulse).Samples.RemoveRange((ExpectedBlockCount * 32), deltaToChDataLength)
+                    GetSignalBySignalType(OximeterSignalType.Pleth).Samples.RemoveRange((ExpectedBlockCount * 32), deltaToChDataLength)
 
                 ElseIf deltaToChDataLength < 0 Then
 
@@ -310,12 +312,12 @@ Public Class OximeterRecordingFile
                     For index As Integer = 1 To Math.Abs(deltaToChDataLength) Step 1
                         ScalableArray.Add(0)
                     Next
-                    GetSignalBySignalType(OximeterSignalType.Pulse).Samples.AddRange(ScalableArray)
+                    GetSignalBySignalType(OximeterSignalType.Pleth).Samples.AddRange(ScalableArray)
 
                 End If
 
                 PulseSamplingRate = 32
-                GetSignalBySignalType(OximeterSignalType.Pulse).SampleRate = PulseSamplingRate
+                GetSignalBySignalType(OximeterSignalType.Pleth).SampleRate = PulseSamplingRate
             End If
         End If
 
@@ -325,8 +327,8 @@ Public Class OximeterRecordingFile
         SamplingRate = errorCount / ExpectedBlockCount
         SamplingRate = Math.Round(SamplingRate, 4)
         GetSignalBySignalType(OximeterSignalType.SpO2).SampleRate = SamplingRate
-        GetSignalBySignalType(OximeterSignalType.LOX).SampleRate = SamplingRate
-        GetSignalBySignalType(OximeterSignalType.PulseRate).SampleRate = SamplingRate
+        GetSignalBySignalType(OximeterSignalType.OximetryArtifact).SampleRate = SamplingRate
+        GetSignalBySignalType(OximeterSignalType.Pulse).SampleRate = SamplingRate
 
         PrimaryReport = sleepDataUPE.StartDate.ToString(StringTable.GetString51()) & StringTable.GetString52() & SamplingRate & StringTable.GetString53() & PrimaryReport
         CountReport = sleepDataUPE.StartDate.ToString(StringTable.GetString51()) & StringTable.GetString52() & PulseSamplingRate & StringTable.GetString54() & CountReport
@@ -507,9 +509,10 @@ Public Class OximeterRecordingFile
                 Dim ImportData As String() = ReadString.Split(" "c)
 
                 Dim currentDateTime As Date = Date.Parse(startTime.ToString(StringTable.GetString59()) & StringTable.GetString55() & ImportData(0).Trim())
-                ' Only the first line in hour 0 moves to the next day, so one midnight
-                ' crossing is handled. Later lines take the new date from startTime.
-                If currentDateTime.Hour = 0 And Not isFirstDataline Then
+                ' Only the first line whose time falls before the previous line's moves to the
+                ' next day, so one midnight crossing is handled. Later lines take the new date
+                ' from startTime.
+                If currentDateTime < startTime And Not isFirstDataline Then
                     currentDateTime = currentDateTime.AddDays(1)
                     isFirstDataline = True
                 End If
