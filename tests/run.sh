@@ -33,5 +33,16 @@ for dll in tests/*/bin/Debug/net48/*.Tests.dll; do
   passed=$((passed + total - fails - skipped))
   failed=$((failed + fails + errors))
 done
+# The serial path runs on .NET 10 against the serial oximeter stand-in (each test starts its own).
+out=$(dotnet test tests/Oximetry.Tests --no-build -nologo 2>&1)
+echo "$out"
+summary=$(grep -oE "Failed: +[0-9]+, Passed: +[0-9]+" <<<"$out" | tail -1)
+if [ -z "$summary" ]; then
+  failed=$((failed + 1))
+else
+  read -r fails total <<<"$(tr -cs '0-9' ' ' <<<"$summary")"
+  passed=$((passed + total))
+  failed=$((failed + fails))
+fi
 echo "$passed passed, $failed failed"
 [ "$failed" -eq 0 ]

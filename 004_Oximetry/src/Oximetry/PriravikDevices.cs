@@ -4,6 +4,8 @@ using System.Linq;
 
 using DalroLor;
 using Resources;
+using RecordingData = App.Sync.RecordSeries;
+using SignalSample = App.Sync.Reading;
 
 namespace Oximetry
 {
@@ -92,6 +94,25 @@ namespace Oximetry
         {
             /* N/A */
             return true;
+        }
+
+        public override ushort Body
+        {
+            get
+            {
+                /* N/A */
+                return 0;
+            }
+
+            set
+            {
+                /* N/A */
+            }
+        }
+
+        public override void Refresh()
+        {
+            /* N/A */
         }
 
         /// <summary>Obtains recordings for the selected sleepstudy, maps them to the IOximeterRecordings. </summary>
@@ -203,9 +224,9 @@ namespace Oximetry
         private void MakeSignals()
         {
             _signals = new List<OximeterSignal>();
-            OximeterSignal SpO2Signal = new OximeterSignal(OximeterSignalType.SpO2);
+            OximeterSignal SpO2Signal = new OximeterSignal(OximeterSignalType.SPO2);
             OximeterSignal PRValue = new OximeterSignal(OximeterSignalType.Pulse);
-            OximeterSignal QualityValue = new OximeterSignal(OximeterSignalType.USER_SIGNAL_A);
+            OximeterSignal QualityValue = new OximeterSignal(OximeterSignalType.OximetryArtifact);
 
             SpO2Signal.SampleRate = 1;
             PRValue.SampleRate = 1;
@@ -248,6 +269,28 @@ namespace Oximetry
                     QualityValue.Samples.Add(0);
                 }
             }
+        }
+
+        public override IOximeterRecording LoadFromFile(string file_path)
+        {
+            throw new NotSupportedException();
+        }
+
+        public override List<IOximeterRecording> LoadOximeterRecordings()
+        {
+            throw new NotSupportedException();
+        }
+
+        public override bool SaveRecordingAsFile(string file_path)
+        {
+            throw new NotSupportedException();
+        }
+
+        /// <summary>The signals are made from the device's readings when the recording is built.</summary>
+        public override string InterpretOximeterRecordingRawData(PatientSafety.SleepData sleep_data)
+        {
+            /* N/A */
+            return string.Empty;
         }
     }
 }

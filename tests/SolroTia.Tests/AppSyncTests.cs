@@ -1,0 +1,29 @@
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using App.Sync;
+using Xunit;
+
+namespace SolroTiaTests {
+    public class AppSyncTests {
+        static readonly DateTime Night = new DateTime(2024, 3, 1, 22, 0, 0);
+
+        static IEnumerable<Reading> Run(int count, int saturation, int pulse) {
+            return Enumerable.Range(0, count).Select(i => new Reading(Night, saturation, 5, pulse, false));
+        }
+
+        [Fact]
+        public void RecordSeriesMarksOnlyRunsOfEqualReadingsLongerThanTheLimitAsLost() {
+            var readings = Run(FrameLayout.Timeout + 1, 93, 70)
+                .Concat(Run(FrameLayout.Timeout, 94, 70))
+                .Concat(new[] { new Reading(Night, 0, 0, 0, true) })
+                .Concat(Run(20, 94, 71)).Concat(new[] { new Reading(Night, 0, 0, 0, true) }).Concat(Run(20, 94, 71))
+                .ToList();
+
+            var series = new RecordSeries(1, readings, true, true, false, false);
+
+            Assert.Equal(Enumerable.Repeat(true, FrameLayout.Timeout + 1), series.Records().Take(FrameLayout.Timeout + 1).Select(r => r.IsRetry()));
+            Assert.DoesNotContain(series.Records().Skip(FrameLayout.Timeout + 1), r => r.IsRetry());
+        }
+    }
+}
