@@ -29,7 +29,7 @@ namespace SolroTia
         public static ucMain Main { get; set; }
 
         public static string studyedffilepath { get; set; }
-        public static SleepTransactionData CurrentStudy { get; set; }
+        public static SleepTransactionData SleepTransactionData { get; set; }
 
         public static bool IsUserAuthenticated;
         public static bool IsDeviceDownloading;
@@ -60,7 +60,7 @@ namespace SolroTia
         }
 
         private static DalroLor.IOximeter oximeter;
-        public static DalroLor.IOximeter Oximeter
+        public static DalroLor.IOximeter CurrentOximeter
         {
             get
             {
@@ -75,7 +75,7 @@ namespace SolroTia
 
         static Global()
         {
-            Global.CurrentStudy = new SleepTransactionData();
+            Global.SleepTransactionData = new SleepTransactionData();
         }
 
         public static void InitializeOrganization()
@@ -169,7 +169,7 @@ namespace SolroTia
                 appDataDirInfo.Create();
             }
 
-            var configPath = MyFinalDecrypt(AppDataPath + PatientConnectionResources.LOCAL_CONFIG_FILENAME);
+            var configPath = GetSerializedObject(AppDataPath + PatientConnectionResources.LOCAL_CONFIG_FILENAME);
 
             if (configPath != null)
             {
@@ -302,7 +302,7 @@ namespace SolroTia
         /// The IV must match that with which the data has been encrypted.
         /// </summary>
         /// <param name="filePath">The filename of the file containing a base-64 encoded string of the file data  encrypted using TripleDES </param>
-        public static string MyFinalDecrypt(string filePath)
+        public static string GetSerializedObject(string filePath)
         {
             string sDecrypted;
 
@@ -454,11 +454,12 @@ namespace SolroTia
                 // Get validity from server support
                 isValid = WebServices.Authenticate(AppConfig.Login, AppConfig.Password, ProductVersion());
             }
+            IsUserAuthenticated = isValid;
 
 
             if (!isValid)
             {
-                SolroTia.UI.frmSettings frmSettings = new SolroTia.UI.frmSettings();
+                SolroTia.frmSettings frmSettings = new SolroTia.frmSettings();
 
                 frmSettings.ucSetup1.txtLogin.Focus();
 
@@ -473,11 +474,11 @@ namespace SolroTia
 
         }
 
-        public static string CreateScreeningIdentifyingString()
+        public static string GetPatientId()
         {
-            string nameFirst = Global.CurrentStudy.Patient.NameFirst.ToLower();
-            string nameLast = Global.CurrentStudy.Patient.NameLast.ToLower();
-            DateTime birthDate = Global.CurrentStudy.Patient.BirthDate.Value;
+            string nameFirst = Global.SleepTransactionData.Patient.NameFirst.ToLower();
+            string nameLast = Global.SleepTransactionData.Patient.NameLast.ToLower();
+            DateTime birthDate = Global.SleepTransactionData.Patient.BirthDate.Value;
 
             string first = Global.AppConfig.DefaultOrganization_ID > 0 ? Global.AppConfig.DefaultOrganization_ID.ToString() : string.Empty;
 
@@ -633,8 +634,144 @@ namespace SolroTia
 
         }
 
+        public static class Constants
+        {
+            public static class Urls
+            {
+                public const string OrganizationsUrl = "api/Organizations";
+            }
+        }
 
+        /// <summary>
+        /// Which screen the main view shows; the wizard's patient fields refresh it.
+        /// </summary>
+        public static ScreenState ScreenState = new ScreenState();
 
+        /// <summary>
+        /// The folder the wizard last saved its study rules from.
+        /// </summary>
+        public static string StartUpPath;
 
+        public static DocumentViewer DocumentViewer
+        {
+            get { return Main == null ? null : Main.documentViewer1; }
+        }
+
+        /// <summary>
+        /// False when the settings file cannot be read.
+        /// </summary>
+        public static bool UserSettingsAvailable
+        {
+            get
+            {
+                try
+                {
+                    return AppConfig != null;
+                }
+                catch (InvalidOperationException)
+                {
+                    return false;
+                }
+            }
+        }
+
+        /// <summary>
+        /// Outside protected mode (-dev, the test oximeter) no credentials go to the service.
+        /// </summary>
+        public static bool IsProtectedMode()
+        {
+            return !DevMode;
+        }
+
+        /// <summary>
+        /// True only with a licence file in the data folder (its text on the first line, the
+        /// Base64 RSA-SHA256 signature on the second) that the vendor's public key, as XML in the
+        /// setting LicensePublicKey, verifies.
+        /// </summary>
+        public static bool IsMedicalDeviceLicensed()
+        {
+            string publicKey = ConfigurationManager.AppSettings["LicensePublicKey"];
+            string licencePath = AppDataPath + "license.key";
+            if (string.IsNullOrEmpty(publicKey) || !File.Exists(licencePath))
+            {
+                return false;
+            }
+            try
+            {
+                string[] licence = File.ReadAllLines(licencePath);
+                using (var rsa = new RSACryptoServiceProvider())
+                {
+                    rsa.FromXmlString(publicKey);
+                    return rsa.VerifyData(Encoding.UTF8.GetBytes(licence[0]), new SHA256CryptoServiceProvider(), Convert.FromBase64String(licence[1]));
+                }
+            }
+            catch (Exception e) when (e is CryptographicException || e is FormatException || e is IndexOutOfRangeException)
+            {
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// The cases stored in the data folder with their case files; a file that cannot be
+        /// decrypted or read is left out.
+        /// </summary>
+        public static List<KeyValuePair<string, SleepTransactionData>> GetStoredCases()
+        {
+            var cases = new List<KeyValuePair<string, SleepTransactionData>>();
+            foreach (string file in Directory.GetFiles(AppDataPath, "*" + PatientConnectionResources.EXTENSION_SLEEP_TRANSACTION_DATA))
+            {
+                try
+                {
+                    var data = DeserializeObject(GetSerializedObject(file), typeof(SleepTransactionData)) as SleepTransactionData;
+                    if (data != null)
+                    {
+                        cases.Add(new KeyValuePair<string, SleepTransactionData>(file, data));
+                    }
+                }
+                catch (InvalidOperationException)
+                {
+                }
+            }
+            return cases;
+        }
+
+        public static ComboBox GetPatientNameCombo()
+        {
+            return Main == null ? null : Main.patientCombo;
+        }
+
+        /// <summary>
+        /// Lists the patients of the stored cases of the chosen organization, each name once.
+        /// </summary>
+        public static void FillThePatientCombo(ComboBox combo)
+        {
+            if (combo == null)
+            {
+                return;
+            }
+            combo.Items.Clear();
+            foreach (string name in GetStoredCases()
+                .Where(c => c.Value.Patient != null && c.Value.Id_Organization == AppConfig.DefaultOrganization_ID)
+                .Select(c => c.Value.Patient.NameFirst + " " + c.Value.Patient.NameLast).Distinct())
+            {
+                combo.Items.Add(name);
+            }
+        }
+    }
+
+    /// <summary>
+    /// The screen the main view shows: the case list alone on Main, the wizard beside it on the others.
+    /// </summary>
+    public class ScreenState
+    {
+        public ScreenStates Current;
+
+        public void Refresh()
+        {
+            if (Global.Main != null)
+            {
+                Global.Main.ShowScreen(Current);
+            }
+        }
     }
 }

@@ -2,7 +2,7 @@ using System;
 using System.Windows.Forms;
 using System.Net.Mail;
 using System.Net;
-using SolroTia.Properties;
+using My.Resources;
 using Microsoft.Win32;
 
 using System.Net.NetworkInformation;
@@ -44,15 +44,15 @@ namespace SolroTia
 		 ctl.Enabled = false;
 		 try {
 
-            if (Global.IMSServiceAvailable()) {
+            if (Global.checkLogin()) {
 
-               if (Global.ConnectionCenterIsInternetAvaliable()) {
+               if (Global.checkInternetConnection()) {
                   
                   // InputBox returns an empty string on Cancel, so Cancel ends up in the
                   // blank-address branch below.
                   string _email = Microsoft.VisualBasic.Interaction.InputBox(PatientSafetyLibrary.BuildStrings.CONNECTION_CENTER_WRONG_FORGOTEN_PASSWORD_QUESTION, PatientSafetyLibrary.BuildStrings.CONNECTION_CENTER_PASSWORD_RECOVERY, "", -1, -1).Trim();
 
-                  if (Global.ConnectionCenterIsValidEmail(_email)) {
+                  if (Global.isEmail(_email)) {
 				  	
 					 User user_info = new User(){email = _email};
 

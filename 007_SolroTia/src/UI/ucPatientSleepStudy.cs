@@ -52,7 +52,7 @@ namespace SolroTia.UI
         #region Variable of _innerTransactionDataEDFBytes
 
         /// <summary>
-        /// Reads the file beside FileName with the Global.GZipFileExt extension on first access and
+        /// Reads the file beside FileName with the PatientConnectionResources.EXTENSION_EDF extension on first access and
         /// keeps the bytes for later reads. An empty FileName leaves the result null. The setter
         /// ignores the assigned value and only clears the cache, so the next read goes back to
         /// disk.
@@ -62,7 +62,7 @@ namespace SolroTia.UI
             get
             {
                 if (_innerTransactionDataEDFBytes == null && !this.FileName.Equals(string.Empty))
-                    _innerTransactionDataEDFBytes = File.ReadAllBytes(Path.ChangeExtension(this.FileName, Global.GZipFileExt));
+                    _innerTransactionDataEDFBytes = File.ReadAllBytes(Path.ChangeExtension(this.FileName, PatientConnectionResources.EXTENSION_EDF));
 
                 return _innerTransactionDataEDFBytes;
             }
@@ -75,12 +75,12 @@ namespace SolroTia.UI
         #endregion // Variable of _innerTransactionDataEDFBytes
         #region Variable of _OMeter
         /// <summary>
-        /// The setter discards its value. The getter always returns Global.D(), whatever was passed
+        /// The setter discards its value. The getter always returns Global.CurrentOximeter, whatever was passed
         /// to the constructor.
         /// </summary>
         public IOximeter Oximeter
         {
-            get { return Global.D(); }
+            get { return Global.CurrentOximeter; }
             set { }
         }
         #endregion // Variable of _OMeter
@@ -218,7 +218,7 @@ namespace SolroTia.UI
         {
         }
         /// <summary>
-        /// The oximeter argument is not stored; Oximeter always comes from Global.D().
+        /// The oximeter argument is not stored; Oximeter always comes from Global.CurrentOximeter.
         /// </summary>
         public ucPatientSleepStudy(IOximeter oximeter)
         {
@@ -249,7 +249,7 @@ namespace SolroTia.UI
             string fileName;
             int index = 1;
 
-            fileName = index + Global.AppDataPath + Global.a(applicationName) + ".cif";
+            fileName = index + Global.AppDataPath + Global.StripNonStringData(applicationName) + ".cif";
 
             fileName = fileName.Replace("\\", "#");
             fileName = fileName.Replace("/", "@");
@@ -260,8 +260,8 @@ namespace SolroTia.UI
         }
 
         /// <summary>
-        /// Uses the same scheme, but the leading counter starts at 1 and rises until no file of
-        /// that name exists at the moment of the check.
+        /// Uses the same scheme, but the leading counter starts at 1 and rises until no case file
+        /// (EXTENSION_SLEEP_TRANSACTION_DATA) of that name exists at the moment of the check.
         /// </summary>
         public static string GetUniqueFileName(string applicationName)
         {
@@ -271,13 +271,13 @@ namespace SolroTia.UI
             do
             {
                 index++;
-                fileName = index + Global.AppDataPath + Global.a(applicationName) + ".cif";
+                fileName = index + Global.AppDataPath + Global.StripNonStringData(applicationName) + ".cif";
                 fileName = fileName.Replace("\\", "#");
                 fileName = fileName.Replace("/", "@");
                 fileName = fileName.Replace(":", "$");
                 fileName = fileName.Replace("?", "%");
 
-            } while (File.Exists(Global.AppDataPath + fileName));
+            } while (File.Exists(Path.ChangeExtension(Global.AppDataPath + fileName, PatientConnectionResources.EXTENSION_SLEEP_TRANSACTION_DATA)));
 
             return Global.AppDataPath + fileName;
         }
@@ -285,22 +285,22 @@ namespace SolroTia.UI
         #endregion
 
         /// <summary>
-        /// When Global.a() is empty, a unique name built from the patient's RequestNumber is passed
+        /// When Global.studyedffilepath is empty, a unique name built from the patient's RequestNumber is passed
         /// to Global.A. For that reason the caller must set RequestNumber first. The return value
-        /// is the name with the Global.XMLFileExt extension.
+        /// is the name with the PatientConnectionResources.EXTENSION_SLEEP_TRANSACTION_DATA extension.
         /// </summary>
         public static string SaveImportedEDF(EDFFile _edf)
         {
-            if (Global.a() == string.Empty)
+            if (Global.studyedffilepath == string.Empty)
             {
-                Global.A(GetUniqueFileName(Global.B().Patient.RequestNumber));
+                Global.studyedffilepath = GetUniqueFileName(Global.SleepTransactionData.Patient.RequestNumber);
             }
 
-            Global.B().EDFBytes = _edf.getEDFFileBytes();
+            Global.SleepTransactionData.EDFBytes = _edf.getEDFFileBytes();
 
-            Global.A(Global.a(), Global.B());
+            Global.WriteToDisk(Global.studyedffilepath, Global.SleepTransactionData);
 
-            return Path.ChangeExtension(Global.a(), Global.XMLFileExt);
+            return Path.ChangeExtension(Global.studyedffilepath, PatientConnectionResources.EXTENSION_SLEEP_TRANSACTION_DATA);
         }
 
         /// <summary>
@@ -362,23 +362,23 @@ namespace SolroTia.UI
                 #endregion	
             }
 
-            Global.B().CreateTime = DateTime.Now;
+            Global.SleepTransactionData.CreateTime = DateTime.Now;
 
             // Each import adds another "Imported EDF. " in front, even if Comments already starts
             // with one.
-            Global.B().Comments = "Imported EDF. " + Global.B().Comments;
-            Global.B().StartTime = edfFile.Header.StartDateTime;
+            Global.SleepTransactionData.Comments = "Imported EDF. " + Global.SleepTransactionData.Comments;
+            Global.SleepTransactionData.StartTime = edfFile.Header.StartDateTime;
             // The duration is counted in int milliseconds. For example, 960 records of 30 s give
             // 28,800,000 ms, which is 8 hours. The product must stay below int.MaxValue, about
             // 24.8 days.
-            Global.B().EndTime = edfFile.Header.StartDateTime.Add(
+            Global.SleepTransactionData.EndTime = edfFile.Header.StartDateTime.Add(
                 new TimeSpan(0, 0, 0, 0, edfFile.Header.DurationOfDataRecordInSeconds * 1000 * edfFile.DataRecords.Count));
 
             // Set RequestNumber before SaveImportedEDF, which may build the file name from it.
-            Global.B().Patient.RequestNumber = ssn;
-            Global.B().Patient.NameLast = lastName;
-            Global.B().Patient.NameFirst = firstName;
-            Global.B().Patient.BirthDate = birthDate;
+            Global.SleepTransactionData.Patient.RequestNumber = ssn;
+            Global.SleepTransactionData.Patient.NameLast = lastName;
+            Global.SleepTransactionData.Patient.NameFirst = firstName;
+            Global.SleepTransactionData.Patient.BirthDate = birthDate;
 
             SaveImportedEDF(edfFile);
         }
@@ -421,12 +421,12 @@ namespace SolroTia.UI
                     if (signal.Label.ToLower().Contains("spo2") ||
                         signal.Label.ToLower().Contains("sao2"))
                     {
-                        signal.Label = SignalType.SpO2.ToString();
+                        signal.Label = SignalType.SPO2.ToString();
                     }
                     else if (signal.Label.ToLower().Contains("pulse") ||
                              signal.Label.ToLower().Contains("heart_rate"))
                     {
-                        signal.Label = SignalType.PR.ToString();
+                        signal.Label = SignalType.Pulse.ToString();
                     }
                     else if (signal.Label.ToLower().Contains("body") &&
                              signal.Label.ToLower().Contains("position"))
@@ -444,7 +444,7 @@ namespace SolroTia.UI
                     else if (signal.Label.ToLower().Contains("effort") ||
                              signal.Label.ToLower().Contains("thorax"))
                     {
-                        signal.Label = SignalType.Thora.ToString();
+                        signal.Label = SignalType.Chest.ToString();
                     }
                     else if (signal.Label.ToLower().Trim().Equals("lm"))
                     {
@@ -497,18 +497,18 @@ namespace SolroTia.UI
                 {
                     if (signal.Label.Contains("nasal_pressure"))
                     {
-                        signal.Label = SolroTia.EDF.SignalType.SpO2.ToString();
+                        signal.Label = SolroTia.EDF.SignalType.SPO2.ToString();
                     }
                     else if (signal.Label.Contains("sao2"))
                     {
-                        signal.Label = SolroTia.EDF.SignalType.PR.ToString();
+                        signal.Label = SolroTia.EDF.SignalType.Pulse.ToString();
                     }
                     else if (signal.Label.Contains("Flow"))
                     {
                         flowNum++;
                         if (flowNum == 1)
                         {
-                            signal.Label = SolroTia.EDF.SignalType.NasalFlow.ToString();
+                            signal.Label = SolroTia.EDF.SignalType.Airflow.ToString();
                         }
                         else if (flowNum == 2)
                         {
@@ -529,7 +529,7 @@ namespace SolroTia.UI
                     }
                     else if (signal.Label.Contains("spo2"))
                     {
-                        signal.Label = SolroTia.EDF.SignalType.Thora.ToString();
+                        signal.Label = SolroTia.EDF.SignalType.Chest.ToString();
                     }
                     else if (signal.Label.Contains("Pulse"))
                     {
@@ -579,7 +579,7 @@ namespace SolroTia.UI
                 {
                     if (signal.Label.Contains("nasal_pressure"))
                     {
-                        signal.Label = SolroTia.EDF.SignalType.SpO2.ToString();
+                        signal.Label = SolroTia.EDF.SignalType.SPO2.ToString();
                     }
                     else if (signal.Label.Contains("effort"))
                     {
@@ -587,7 +587,7 @@ namespace SolroTia.UI
                     }
                     else if (signal.Label.Contains("Plethysmogram"))
                     {
-                        signal.Label = SolroTia.EDF.SignalType.NasalFlow.ToString();
+                        signal.Label = SolroTia.EDF.SignalType.Airflow.ToString();
                     }
                     else if (signal.Label.Contains("Flow"))
                     {
@@ -722,11 +722,11 @@ namespace SolroTia.UI
                 MsgBoxStyle.YesNo,
                 "Confirm");
 
-            // Only a Yes answer deletes anything. The Global.GZipFileExt file goes first, then
+            // Only a Yes answer deletes anything. The PatientConnectionResources.EXTENSION_EDF file goes first, then
             // FileName itself, and a missing file is skipped.
             if (result == MsgBoxResult.Yes)
             {
-                FileInfo file = new FileInfo(Path.ChangeExtension(this.FileName, Global.GZipFileExt));
+                FileInfo file = new FileInfo(Path.ChangeExtension(this.FileName, PatientConnectionResources.EXTENSION_EDF));
                 if (file.Exists)
                 {
                     file.Delete();
@@ -759,6 +759,15 @@ namespace SolroTia.UI
         public virtual void OnDownloadStatus(object   sender,
                               OximeterDownloadStatusEventArgs e)
         {
+        }
+
+        /// <summary>
+        /// Hands the device's download progress to OnDownloadStatus.
+        /// </summary>
+        public void InitializeControl(IOximeter m)
+        {
+            if (m != null)
+                m.IOximeterDownloadStatusChanged += OnDownloadStatus;
         }
 
         #region Event Raisers

@@ -49,9 +49,9 @@ namespace SolroTia.UI
 
         protected override void OnLoad(EventArgs e)
         {
-            txtLogin.Text = Global.GetClientsSettings().Login;
-            txtPassword.Text = Global.GetClientsSettings().Password;
-            ckLaunchWizard.Checked = Global.GetClientsSettings().LaunchWizardImmediately;
+            txtLogin.Text = Global.AppConfig.Login;
+            txtPassword.Text = Global.AppConfig.Password;
+            ckLaunchWizard.Checked = Global.AppConfig.LaunchWizardImmediately;
             // The picker stays hidden unless the organization list is fetched below with the
             // stored credentials.
             SelectOrganizationComboBox.Visible = false;
@@ -86,7 +86,7 @@ namespace SolroTia.UI
                 organizationList.Add(new KeyValuePair(organization.id.Value, organization.name));
                 // If the stored default matches no returned organization, selectedIndex stays 0
                 // and the first organization becomes the default.
-                if (organization.id == Global.GetClientsSettings().DefaultOrganization_ID)
+                if (organization.id == Global.AppConfig.DefaultOrganization_ID)
                 {
                     selectedIndex = index;
                 }
@@ -107,9 +107,9 @@ namespace SolroTia.UI
             // even if the dialog is later cancelled.
             if (organizations.Count>0)
             {
-                Global.GetClientsSettings().DefaultOrganization_ID =
+                Global.AppConfig.DefaultOrganization_ID =
                                ((KeyValuePair)SelectOrganizationComboBox.SelectedItem).Key;
-                Global.SaveClientSettings(Global.GetClientsSettings());
+                Global.SaveAppConfiguration(Global.AppConfig);
             }
 
             // The picker is shown only when there is a real choice; a single organization is
@@ -148,20 +148,20 @@ namespace SolroTia.UI
             // Settings are saved whatever the outcome; on success the organization list has just
             // been refetched, so the id stored below comes from the fresh list.
             AuthenticateUser();
-            Global.GetClientsSettings().Login = txtLogin.Text;
-            Global.GetClientsSettings().Password = txtPassword.Text;
-            Global.GetClientsSettings().LaunchWizardImmediately = ckLaunchWizard.Checked;
+            Global.AppConfig.Login = txtLogin.Text;
+            Global.AppConfig.Password = txtPassword.Text;
+            Global.AppConfig.LaunchWizardImmediately = ckLaunchWizard.Checked;
             if (SelectOrganizationComboBox.Items.Count > 0)
             {
-                Global.GetClientsSettings().DefaultOrganization_ID =
+                Global.AppConfig.DefaultOrganization_ID =
                     ((KeyValuePair) SelectOrganizationComboBox.SelectedItem).Key;
             }
             else
             {
                 // int.MinValue marks that no organization is selected.
-                Global.GetClientsSettings().DefaultOrganization_ID = int.MinValue;
+                Global.AppConfig.DefaultOrganization_ID = int.MinValue;
             }
-            Global.SaveClientSettings(Global.GetClientsSettings());
+            Global.SaveAppConfiguration(Global.AppConfig);
 
             Form mainForm = this.Parent as Form;
             // Only a successful authentication closes the dialog with OK; any other outcome
@@ -199,7 +199,7 @@ namespace SolroTia.UI
             lblConnectionStatus.Text = "";
             try
             {
-                if (Global.IsProtectedMode() && Global.GetWebService().Authenticate(txtLogin.Text, txtPassword.Text, Global.GetTargetEnvironmentID()))
+                if (Global.IsProtectedMode() && Global.WebServices.Authenticate(txtLogin.Text, txtPassword.Text, Global.ProductVersion()))
                 {
                     lblTestLogin.ForeColor = System.Drawing.Color.Green;
                     lblTestLogin.Text = txtSuccessLogin;
@@ -230,21 +230,21 @@ namespace SolroTia.UI
         {
             if (((ComboBox) sender).Items.Count > 0)
             {
-                Global.GetClientsSettings().DefaultOrganization_ID =
+                Global.AppConfig.DefaultOrganization_ID =
                     ((KeyValuePair) ((ComboBox) sender).SelectedItem).Key;
             }
             else
             {
                 // Uses the same no-organization marker as OnSaveClick.
-                Global.GetClientsSettings().DefaultOrganization_ID = int.MinValue;
+                Global.AppConfig.DefaultOrganization_ID = int.MinValue;
             }
             // Clearing and restoring txtPFname keeps its text but raises its TextChanged handlers
             // when it was not empty.
-            string temp = Global.GetMainForm().ucWizard1.txtPFname.Text;
-            Global.GetMainForm().ucWizard1.txtPFname.Clear();
-            Global.GetMainForm().ucWizard1.txtPFname.Text = temp;
+            string temp = Global.Main.ucWizard1.txtPFname.Text;
+            Global.Main.ucWizard1.txtPFname.Clear();
+            Global.Main.ucWizard1.txtPFname.Text = temp;
             // lets save settings
-            Global.SaveClientSettings(Global.GetClientsSettings());
+            Global.SaveAppConfiguration(Global.AppConfig);
             // Runs on every selection change, including those raised while
             // FillSelectOrganizationCombo fills the list.
             Global.FillThePatientCombo(Global.GetPatientNameCombo());

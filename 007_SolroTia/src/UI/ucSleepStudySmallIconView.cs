@@ -10,7 +10,7 @@ using System.Net;
 using System.Threading;
 using System.Windows.Forms;
 using DalroLor;
-using SolroTia.Properties;
+using My.Resources;
 using PatientSafety;
 using PatientSafety.HttpClient;
 using PatientSafety.HttpClient.Models;
@@ -42,22 +42,22 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
 
     public ucSleepStudySmallIconView() => InitializeComponent();
 
-    public override void AddRecord(SleepTransactionData transaction, string transactionFileName) {
-        Data = transactionFileName;
-        SetData(transaction);
+    public override void OpenSleepStudy(SleepTransactionData transaction, string transactionFileName) {
+        FileName = transactionFileName;
+        TransactionData = transaction;
 
-        if (GetData() != null && GetData().Patient == null) {
+        if (TransactionData != null && TransactionData.Patient == null) {
             patientPicture.Image = Resources.icon_crashed;
             // DateTime.MinValue means unset and is shown as an empty caption.
-            var stringText = GetData().UploadedLastDateTime == DateTime.MinValue ? string.Empty : GetData().UploadedLastDateTime.ToShortDateString();
+            var stringText = TransactionData.UploadedLastDateTime == DateTime.MinValue ? string.Empty : TransactionData.UploadedLastDateTime.ToShortDateString();
             patientLink.Text = stringText;
             patientLink.Enabled = false;
             dataLink.Text = Resources.Ha_File;
         }
         else {
-            patientName.Text = string.Format(Resources.SN_s_, GetData().Patient.NameFirst, GetData().Patient.NameLast);
-            labelFax.Text = GetData().Patient.Phone;
-            if (GetData().StartTime == DateTime.MinValue) {
+            patientName.Text = string.Format(Resources.SN_s_, TransactionData.Patient.NameFirst, TransactionData.Patient.NameLast);
+            labelFax.Text = TransactionData.Patient.Phone;
+            if (TransactionData.StartTime == DateTime.MinValue) {
                 // Index 0 and 1 are the EDF and Compumedic items, by AddRange order; reordering
                 // the menu changes what gets hidden.
                 contextMenu.Items[0].Visible = false;
@@ -74,7 +74,7 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
                 contextMenu.Items[0].Visible = true;
                 contextMenu.Items[1].Visible = true;
                 patientPicture.Image = Resources.icon_have_transaction;
-                var stringText = GetData().StartTime == DateTime.MinValue ? string.Empty : GetData().StartTime.ToShortDateString();
+                var stringText = TransactionData.StartTime == DateTime.MinValue ? string.Empty : TransactionData.StartTime.ToShortDateString();
                 patientLink.Text = stringText;
                 // Drops the handler attached in InitializeComponent, so the date caption does
                 // nothing when clicked.
@@ -87,21 +87,21 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
 
             // Pink from three days before the due time onward. Due on the 10th at 09:00, it turns
             // pink after the 7th at 09:00 and stays pink once overdue.
-            if (GetData().RequiredByDateTime != DateTime.MinValue && GetData().RequiredByDateTime - new TimeSpan(3, 0, 0, 0) < DateTime.Now) {
+            if (TransactionData.RequiredByDateTime != DateTime.MinValue && TransactionData.RequiredByDateTime - new TimeSpan(3, 0, 0, 0) < DateTime.Now) {
                 labelFax.BackColor = Color.Pink;
             }
         } 
     }
 
-	public override void AddRecord(KeyValuePair<string, SleepTransactionData> pair)
+	public override void ImportSleepStudy(KeyValuePair<string, SleepTransactionData> pair)
 	{
-		Data = pair.Key;
-		SetData(pair.Value);
+		FileName = pair.Key;
+		TransactionData = pair.Value;
 
-		if (GetData() != null && GetData().Patient != null)
+		if (TransactionData != null && TransactionData.Patient != null)
 		{
-			patientName.Text = string.Format(Resources.SN_s_, GetData().Patient.NameFirst, GetData().Patient.NameLast);
-			labelFax.Text = GetData().Patient.Phone;
+			patientName.Text = string.Format(Resources.SN_s_, TransactionData.Patient.NameFirst, TransactionData.Patient.NameLast);
+			labelFax.Text = TransactionData.Patient.Phone;
 		}
 		else
 		{
@@ -110,12 +110,12 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
 		}
 
 		// A set upload time switches the caption to Web_Output, so a click goes to ExportToEDF.
-		if (GetData().UploadedLastDateTime != DateTime.MinValue)
+		if (TransactionData.UploadedLastDateTime != DateTime.MinValue)
 		{
 			patientPicture.Image = Resources.icon_data_is_stored_on_server;
 			dataLink.Text = Resources.Web_Output;
 		}
-		var stringText = GetData().StartTime == DateTime.MinValue ? string.Empty : GetData().StartTime.ToString(Resources.Log_DateTime_Format);
+		var stringText = TransactionData.StartTime == DateTime.MinValue ? string.Empty : TransactionData.StartTime.ToString(Resources.Log_DateTime_Format);
 		patientLink.Text = stringText;
 		patientLink.Click -= Link_MouseClick;
 		patientLink.ActiveLinkColor = Color.Black;
@@ -165,7 +165,7 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
 
 	private void Link_MouseClick(object sender, EventArgs e)
 	{
-		OpenNewCase();
+		RaiseEditPatient();
 	}
 
 	private void dataLink_MouseClick(object sender, EventArgs e)
@@ -177,17 +177,17 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
 		{
 			try
 			{
-                string serializedObject = Global.GetSerializedObject(Data);
-				Global.SaveObjectsToFile(Global.DeserializeObject(serializedObject, typeof(SleepTransactionData)) as SleepTransactionData);
-				Global.SetActiveSettingsFile(Data);
-				Global.SleepTransactionData.Id_Organization = Global.GetSettings().DefaultOrganization_ID;
+                string serializedObject = Global.GetSerializedObject(FileName);
+				Global.SleepTransactionData = Global.DeserializeObject(serializedObject, typeof(SleepTransactionData)) as SleepTransactionData;
+				Global.studyedffilepath = FileName;
+				Global.SleepTransactionData.Id_Organization = Global.AppConfig.DefaultOrganization_ID;
 			}
 			catch (Exception ex)
 			{
-				Log.Disclaimer();
-				Log.Write(Resources.EG_Exception_ + ex.Message);
-				Log.Write(Resources.ES_Stack_Trace_ + Environment.NewLine + Environment.NewLine + ex.StackTrace);
-				Log.Disclaimer();
+				Log.EnterLogBlock();
+				Log.AddNewLogEntry(Resources.EG_Exception_ + ex.Message);
+				Log.AddNewLogEntry(Resources.ES_Stack_Trace_ + Environment.NewLine + Environment.NewLine + ex.StackTrace);
+				Log.EnterLogBlock();
 			}
 			// Runs whether or not the try block failed, so the list is rebuilt either way.
 			Global.DocumentViewer.CreatePatientRecordControls();
@@ -198,13 +198,13 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
 		}
 		else if (dataLink.Text == Resources.MA_export_sleep_study)
 		{
-            string serializedObject = Global.GetSerializedObject(Data);
-			Global.SaveObjectsToFile(Global.DeserializeObject(serializedObject, typeof(SleepTransactionData)) as SleepTransactionData);
-			Log.Write(Resources.CT_open_a_new_case + Global.SleepTransactionData.Patient.NameFirst + Resources.AB_space + Global.SleepTransactionData.Patient.NameLast);
+            string serializedObject = Global.GetSerializedObject(FileName);
+			Global.SleepTransactionData = Global.DeserializeObject(serializedObject, typeof(SleepTransactionData)) as SleepTransactionData;
+			Log.AddNewLogEntry(Resources.CT_open_a_new_case + Global.SleepTransactionData.Patient.NameFirst + Resources.AB_space + Global.SleepTransactionData.Patient.NameLast);
 			// The settings file is made active before the organization ID is set on
 			// Global.SleepTransactionData.
-			Global.SetActiveSettingsFile(Data);
-			Global.SleepTransactionData.Id_Organization = Global.GetSettings().DefaultOrganization_ID;
+			Global.studyedffilepath = FileName;
+			Global.SleepTransactionData.Id_Organization = Global.AppConfig.DefaultOrganization_ID;
 			var pidNumber = Global.SleepTransactionData.Patient.RequestNumber;
 			var nameFirst = Global.SleepTransactionData.Patient.NameFirst;
 			var nameLast = Global.SleepTransactionData.Patient.NameLast;
@@ -213,9 +213,9 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
 			// An empty request number gets a newly created PID.
 			if (pidNumber.Equals(string.Empty))
 			{
-				pidNumber = Global.CreateNewPIDNumber();
+				pidNumber = Global.GetPatientId();
 			}
-			SaveBlankEDFFile(Path.ChangeExtension(Global.CreateEDFFileName(), Resources.Bf_edf), nameFirst, nameLast, pidNumber, dateTime.Value);
+			ImportEDF(Path.ChangeExtension(Global.studyedffilepath, Resources.Bf_edf), nameFirst, nameLast, pidNumber, dateTime.Value);
 			var fileManager = new FileManager();
 			// The name passed is the study length as a TimeSpan string, e.g. 22:00 to 05:30 gives
 			// "07:30:00".
@@ -228,10 +228,10 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
 	{
 		// Both server availability and a signed-in user are needed; with neither, only the
 		// authentication message is shown.
-		if (Global.HttpAvailability && Global.IsUserAuthenticated)
+		if (Global.checkLogin() && Global.IsUserAuthenticated)
 		{
             var sleepStudyReviewForm = new SleepStudyReviewForm();
-            string serializedObject = Global.GetSerializedObject(Data);
+            string serializedObject = Global.GetSerializedObject(FileName);
             sleepStudyReviewForm.transaction = Global.DeserializeObject(serializedObject, typeof(SleepTransactionData)) as SleepTransactionData;
 			// The name is built from start time, end time and case GUID, so a report already on
 			// disk is opened without contacting the server.
@@ -260,12 +260,12 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
 
 	private void ExportEDF_Click(object sender, EventArgs e)
 	{
-		SelectEDF();
+		ExportAsCif();
 	}
 
 	private void exportCompumedic_Click(object sender, EventArgs e)
 	{
-		ExportToCompumedic();
+		ExportAsText();
 	}
 
 	private void deleteSleepStudyToolStripMenuItem_Click(object sender, EventArgs e)
@@ -351,7 +351,7 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
 		this.dataLink.Click += new System.EventHandler(this.dataLink_MouseClick);
 		this.dataLink.MouseEnter += new System.EventHandler(this.ucPatientSleepStudyMouseOver);
 		this.patientPicture.Cursor = System.Windows.Forms.Cursors.Hand;
-		this.patientPicture.Image = SolroTia.Properties.Resources.icon_data_is_incomplete;
+		this.patientPicture.Image = My.Resources.Resources.icon_data_is_incomplete;
 		this.patientPicture.Location = new System.Drawing.Point(1, 1);
 		this.patientPicture.Name = "patientPicture";
 		this.patientPicture.Size = new System.Drawing.Size(24, 24);
@@ -417,16 +417,16 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
             {
                 var parameters = new Dictionary<string, object>{{ Resources.guidCase, transaction.GuidCase }};
                 // The first returned report for this case GUID is used.
-                var id = ReportManagerHttpClientWrapper.Get<Report>(Global.GetSettings().Login, Global.GetSettings().Password, Resources.Report, parameters, 100, 0)[0].id;
+                var id = ReportManagerHttpClientWrapper.Get<Report>(Global.AppConfig.Login, Global.AppConfig.Password, Resources.Report, parameters, 100, 0)[0].id;
                 // PostPdf is called before GetPdf for the same report id.
-                ReportManagerHttpClientWrapper.PostPdf(Global.GetSettings().Login, Global.GetSettings().Password, id.Value);
-                var pdf = ReportManagerHttpClientWrapper.GetPdf(Global.GetSettings().Login, Global.GetSettings().Password, id.Value);
+                ReportManagerHttpClientWrapper.PostPdf(Global.AppConfig.Login, Global.AppConfig.Password, id.Value);
+                var pdf = ReportManagerHttpClientWrapper.GetPdf(Global.AppConfig.Login, Global.AppConfig.Password, id.Value);
                 // FileMode.Create replaces any existing file at this path.
                 using (var fileStream = new FileStream(pdfFileName, FileMode.Create, FileAccess.Write))
                 {
                     fileStream.Write(pdf, 0, pdf.Length);
                 }
-                Log.WriteLine(Resources.CreatedPdf + pdfFileName);
+                Log.AddNewLogEntry(Resources.CreatedPdf + pdfFileName);
                 Process.Start(pdfFileName);
             }
             catch (WebException ex)
@@ -435,10 +435,10 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
                 // exception and stack trace.
                 MessageBox.Show(ex.Message, Resources.WebException, MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
                 var text = Resources.StringZeroValue;
-                text = text + Resources.UserPasswordWithValue + Global.GetSettings().Login + Resources.Symbol126;
+                text = text + Resources.UserPasswordWithValue + Global.AppConfig.Login + Resources.Symbol126;
                 text = text + Resources.EG_Exception_ + ex.Message + Resources.Symbol126;
                 text = text + Resources.ES_Stack_Trace_ + Environment.NewLine + Environment.NewLine + ex.StackTrace;
-                ConnectionCenter.SendMessageToTeam(text);
+                ConnectionCenter.ReportError(text);
             }
         }
     }

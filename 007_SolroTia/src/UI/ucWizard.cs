@@ -242,7 +242,7 @@ namespace SolroTia.UI
             // pictureBoxPatient
             // 
             this.pictureBoxPatient.Cursor = System.Windows.Forms.Cursors.Hand;
-            this.pictureBoxPatient.Image = global::SolroTia.UI.My.Resources.Resources.Icon_Patient;
+            this.pictureBoxPatient.Image = global::My.Resources.Resources.Patient;
             this.pictureBoxPatient.Location = new System.Drawing.Point(11, 19);
             this.pictureBoxPatient.Name = "pictureBoxPatient";
             this.pictureBoxPatient.Size = new System.Drawing.Size(54, 54);
@@ -479,7 +479,7 @@ namespace SolroTia.UI
             // 
             // pictureBoxDevice
             // 
-            this.pictureBoxDevice.Image = global::SolroTia.UI.My.Resources.Resources.Warning;
+            this.pictureBoxDevice.Image = global::My.Resources.Resources.Warning;
             this.pictureBoxDevice.Location = new System.Drawing.Point(13, 20);
             this.pictureBoxDevice.Name = "pictureBoxDevice";
             this.pictureBoxDevice.Size = new System.Drawing.Size(65, 60);
@@ -591,9 +591,9 @@ namespace SolroTia.UI
 
             // The rule boxes are filled before the KeyUp handlers are attached, so filling them
             // does not run validation.
-            ucSleepStudyDeviceRules1.minDurationTextBox.Text = Global.GlobalDevice.STUDY_MIN_HR_DURATION.ToString();
-            ucSleepStudyDeviceRules1.maxDurationTextBox.Text = Global.GlobalDevice.STUDY_MAX_HR_DURATION.ToString();
-            ucSleepStudyDeviceRules1.txtWithinMinutes.Text = Global.GlobalDevice.STUDY_MAX_MINUTES_BETWEEN_RECORDINGS.ToString();
+            ucSleepStudyDeviceRules1.minDurationTextBox.Text = Global.AppConfig.STUDY_MIN_HR_DURATION.ToString();
+            ucSleepStudyDeviceRules1.maxDurationTextBox.Text = Global.AppConfig.STUDY_MAX_HR_DURATION.ToString();
+            ucSleepStudyDeviceRules1.txtWithinMinutes.Text = Global.AppConfig.STUDY_MAX_MINUTES_BETWEEN_RECORDINGS.ToString();
 
             ucSleepStudyDeviceRules1.minDurationTextBox.KeyUp += new KeyEventHandler(minDurationTextBox_KeyUp);
             ucSleepStudyDeviceRules1.maxDurationTextBox.KeyUp += new KeyEventHandler(maxDurationTextBox_KeyUp);
@@ -727,9 +727,9 @@ namespace SolroTia.UI
             Color highlightColor = Color.FromArgb(255, 204, 204);
 
             //This will remove any empty space that if user want juse the with in time textbox or the above two textboxes
-            ucSleepStudyDeviceRules1.minDurationTextBox.Text = Global.GlobalDevice.STUDY_MIN_HR_DURATION.ToString();
-            ucSleepStudyDeviceRules1.maxDurationTextBox.Text = Global.GlobalDevice.STUDY_MAX_HR_DURATION.ToString();
-            ucSleepStudyDeviceRules1.txtWithinMinutes.Text = Global.GlobalDevice.STUDY_MAX_MINUTES_BETWEEN_RECORDINGS.ToString();
+            ucSleepStudyDeviceRules1.minDurationTextBox.Text = Global.AppConfig.STUDY_MIN_HR_DURATION.ToString();
+            ucSleepStudyDeviceRules1.maxDurationTextBox.Text = Global.AppConfig.STUDY_MAX_HR_DURATION.ToString();
+            ucSleepStudyDeviceRules1.txtWithinMinutes.Text = Global.AppConfig.STUDY_MAX_MINUTES_BETWEEN_RECORDINGS.ToString();
 
             // These are set on the ucWizardDownload type itself, so every row control shares the
             // same criteria.
@@ -745,7 +745,7 @@ namespace SolroTia.UI
             if (radioButtonSearchByCriteria.Checked)
             {
 
-                List<SleepStudy> sleepStudies = GetStudies(Global.GlobalDevice.STUDY_MAX_MINUTES_BETWEEN_RECORDINGS, Global.GlobalDevice.STUDY_MIN_HR_DURATION, Global.GlobalDevice.STUDY_MAX_HR_DURATION);
+                List<SleepStudy> sleepStudies = GetStudies(Global.AppConfig.STUDY_MAX_MINUTES_BETWEEN_RECORDINGS, Global.AppConfig.STUDY_MIN_HR_DURATION, Global.AppConfig.STUDY_MAX_HR_DURATION);
 
                 lblNumberOfSleepStudies.Visible = true;
                 lblNumberOfSleepStudiesSentence.Visible = true;
@@ -861,9 +861,9 @@ namespace SolroTia.UI
 
             // The repository file name is created once and then reused. It has to come after
             // UpdateTransactionData, which sets the RequestNumber it is built from.
-            if (string.IsNullOrWhiteSpace(Global.RepositoryFilename))
+            if (string.IsNullOrWhiteSpace(Global.studyedffilepath))
             {
-                Global.RepositoryFilename = GetRepositoryFilename(Global.SleepTransactionData.Patient.RequestNumber);
+                Global.studyedffilepath = GetUniqueFileName(Global.SleepTransactionData.Patient.RequestNumber);
             }
 
             FileManager fileManager = new FileManager();
@@ -898,10 +898,10 @@ namespace SolroTia.UI
                 foreach (Control control in panelSleepStudyRecordings.Controls)
                 {
                     if (control is ucRecording)
-                        if (((ucRecording)control).IsSelected())
-                            singleSleepStudy.Add(((ucRecording)control).GetRecording());
+                        if (((ucRecording)control).IsChecked)
+                            singleSleepStudy.Add(((ucRecording)control).Recording);
                 }
-                if (singleSleepStudy.Count > 0 && IsStudyEdfValid(singleSleepStudy.Recordings))
+                if (singleSleepStudy.Count > 0 && CheckDownloadRange(singleSleepStudy.Recordings))
                     fileManager.AddStudy(singleSleepStudy.Duration.ToString(), singleSleepStudy);
                 else
                     return;
@@ -969,39 +969,39 @@ namespace SolroTia.UI
 
             // Validate if entration is integer or not.
             // Validate HR Min.
-            try { Global.GlobalDevice.STUDY_MIN_HR_DURATION = Int32.Parse(ucSleepStudyDeviceRules1.minDurationTextBox.Text); }
+            try { Global.AppConfig.STUDY_MIN_HR_DURATION = Int32.Parse(ucSleepStudyDeviceRules1.minDurationTextBox.Text); }
             catch (System.FormatException)
             {
                 MessageBox.Show(Language.CurrentLanguage.IntegerTypeMinHRDuration, Language.CurrentLanguage.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Warning);
-                ucSleepStudyDeviceRules1.minDurationTextBox.Text = Global.GlobalDevice.STUDY_MIN_HR_DURATION.ToString();
+                ucSleepStudyDeviceRules1.minDurationTextBox.Text = Global.AppConfig.STUDY_MIN_HR_DURATION.ToString();
                 ucSleepStudyDeviceRules1.minDurationTextBox.Focus();
                 return;
             }
 
             // Validate HR Max.
-            try { Global.GlobalDevice.STUDY_MAX_HR_DURATION = Int32.Parse(ucSleepStudyDeviceRules1.maxDurationTextBox.Text); }
+            try { Global.AppConfig.STUDY_MAX_HR_DURATION = Int32.Parse(ucSleepStudyDeviceRules1.maxDurationTextBox.Text); }
             catch (System.FormatException)
             {
                 MessageBox.Show(Language.CurrentLanguage.IntegerTypeMaxHRDuration, Language.CurrentLanguage.ApplicationName, MessageBoxButtons.OK,MessageBoxIcon.Warning);
-                ucSleepStudyDeviceRules1.maxDurationTextBox.Text = Global.GlobalDevice.STUDY_MAX_HR_DURATION.ToString();
+                ucSleepStudyDeviceRules1.maxDurationTextBox.Text = Global.AppConfig.STUDY_MAX_HR_DURATION.ToString();
                 ucSleepStudyDeviceRules1.maxDurationTextBox.Focus();
                 return;
             }
 
 
             // Validate Keep Studies Within.
-            try { Global.GlobalDevice.STUDY_MAX_MINUTES_BETWEEN_RECORDINGS = Int32.Parse(ucSleepStudyDeviceRules1.txtWithinMinutes.Text); }
+            try { Global.AppConfig.STUDY_MAX_MINUTES_BETWEEN_RECORDINGS = Int32.Parse(ucSleepStudyDeviceRules1.txtWithinMinutes.Text); }
             catch (System.FormatException)
             {
                 MessageBox.Show(Language.CurrentLanguage.IntegerTypeKeepStudyIn, Language.CurrentLanguage.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Warning);
-                ucSleepStudyDeviceRules1.txtWithinMinutes.Text = Global.GlobalDevice.STUDY_MAX_MINUTES_BETWEEN_RECORDINGS.ToString();
+                ucSleepStudyDeviceRules1.txtWithinMinutes.Text = Global.AppConfig.STUDY_MAX_MINUTES_BETWEEN_RECORDINGS.ToString();
                 ucSleepStudyDeviceRules1.txtWithinMinutes.Focus();
                 return;
             }
 
 
-            Global.SaveSettings(Global.GlobalDevice);
-            Global.StartUpPath = Global.GetApplicationLocalAppDataPath();
+            Global.SaveAppConfiguration(Global.AppConfig);
+            Global.StartUpPath = Global.AppDataPath;
             if (Global.CurrentOximeter != null && Global.CurrentOximeter.IsConnected)
                 LoadRecordingsMatchingCriteria(Global.CurrentOximeter);
 
@@ -1107,11 +1107,11 @@ namespace SolroTia.UI
                     lblWizardSleepStudyHeading.Visible = true;
 
                     // Save the received Criteria for futher usage.
-                    Global.GlobalDevice.STUDY_MIN_HR_DURATION = Convert.ToInt32(ucSleepStudyDeviceRules1.minDurationTextBox.Text);
-                    Global.GlobalDevice.STUDY_MAX_HR_DURATION = Convert.ToInt32(ucSleepStudyDeviceRules1.maxDurationTextBox.Text);
-                    Global.GlobalDevice.STUDY_MAX_MINUTES_BETWEEN_RECORDINGS = Convert.ToInt32(ucSleepStudyDeviceRules1.txtWithinMinutes.Text);
-                    Global.SaveSettings(Global.GlobalDevice);
-                    Global.StartUpPath = Global.GetApplicationLocalAppDataPath();
+                    Global.AppConfig.STUDY_MIN_HR_DURATION = Convert.ToInt32(ucSleepStudyDeviceRules1.minDurationTextBox.Text);
+                    Global.AppConfig.STUDY_MAX_HR_DURATION = Convert.ToInt32(ucSleepStudyDeviceRules1.maxDurationTextBox.Text);
+                    Global.AppConfig.STUDY_MAX_MINUTES_BETWEEN_RECORDINGS = Convert.ToInt32(ucSleepStudyDeviceRules1.txtWithinMinutes.Text);
+                    Global.SaveAppConfiguration(Global.AppConfig);
+                    Global.StartUpPath = Global.AppDataPath;
 
                 }
                 else 
@@ -1202,9 +1202,9 @@ namespace SolroTia.UI
                     return;
                 }
 
-                if (string.IsNullOrWhiteSpace(Global.RepositoryFilename))
+                if (string.IsNullOrWhiteSpace(Global.studyedffilepath))
                 {
-                    Global.RepositoryFilename = GetRepositoryFilename(Global.SleepTransactionData.Patient.RequestNumber);
+                    Global.studyedffilepath = GetUniqueFileName(Global.SleepTransactionData.Patient.RequestNumber);
                 }
                 string inputPatientFName = txtPFname.Text.Trim();
                 string inputPatientLName = txtPLname.Text.Trim();
@@ -1214,7 +1214,7 @@ namespace SolroTia.UI
                 
                 // The study below reads StartTime, EndTime and EDFBytes from
                 // Global.SleepTransactionData after this call, not from the chosen file.
-                UploadEDFFile(fileOpenDialog.FileName, inputPatientFName, inputPatientLName, inputPatientRequestNumber, inputPatientBirthDate);
+                ImportEDF(fileOpenDialog.FileName, inputPatientFName, inputPatientLName, inputPatientRequestNumber, inputPatientBirthDate);
 
                 FileManager fileManager = new FileManager();
                 fileManager.AddStudy((Global.SleepTransactionData.EndTime - Global.SleepTransactionData.StartTime).ToString(), Global.SleepTransactionData.EDFBytes);
@@ -1231,7 +1231,7 @@ namespace SolroTia.UI
         /// <param name="e"></param>
         private void viewReports_Click(object sender, EventArgs e)
         {
-            Global.ViewFileManagement();
+            Global.ShowConfigurationFolder();
         }
 
         #endregion
@@ -1296,7 +1296,7 @@ namespace SolroTia.UI
         {
             bool result = true;
 
-            if (Global.IsOperatorAvailable)
+            if (Global.checkInternetConnection())
             {
                 if (Global.UserSettingsAvailable)
                 {

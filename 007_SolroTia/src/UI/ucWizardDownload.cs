@@ -163,7 +163,7 @@ namespace SolroTia.UI
         }
         #endregion
 
-        public override void DownloadStatusChanged(object sender, OximeterDownloadStatusEventArgs e)
+        public override void OnDownloadStatus(object sender, OximeterDownloadStatusEventArgs e)
         {
             // Once the bar reaches 100, later updates are ignored. A zero total is skipped because
             // the division would give NaN or infinity, which Convert.ToInt32 rejects. For example,
@@ -243,7 +243,7 @@ namespace SolroTia.UI
             // 
             // pictureBox2
             // 
-            this.pictureBox2.Image = global::PatientSafetyConnectionCenter.My.Resources.Resources.Right;
+            this.pictureBox2.Image = global::My.Resources.Resources.Right;
             this.pictureBox2.InitialImage = null;
             this.pictureBox2.Location = new System.Drawing.Point(36, 8);
             this.pictureBox2.Name = SolroTia.MDI.IDSA_LibWrapper.strings.PICTURE_STUDY_STATUS;

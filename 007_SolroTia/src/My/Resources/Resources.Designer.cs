@@ -113,5 +113,197 @@ namespace My.Resources
                 return ((System.Drawing.Bitmap)(ResourceManager.GetObject("upload_icon", resourceCulture)));
             }
         }
+
+        internal static string AB_space {
+            get {
+                return ResourceManager.GetString("AB_space", resourceCulture);
+            }
+        }
+
+        internal static string Bf_edf {
+            get {
+                return ResourceManager.GetString("Bf_edf", resourceCulture);
+            }
+        }
+
+        internal static string CT_open_a_new_case {
+            get {
+                return ResourceManager.GetString("CT_open_a_new_case", resourceCulture);
+            }
+        }
+
+        internal static string Configuration_Settings_Incorrect {
+            get {
+                return ResourceManager.GetString("Configuration_Settings_Incorrect", resourceCulture);
+            }
+        }
+
+        internal static string CreatedPdf {
+            get {
+                return ResourceManager.GetString("CreatedPdf", resourceCulture);
+            }
+        }
+
+        internal static string EG_Exception_ {
+            get {
+                return ResourceManager.GetString("EG_Exception_", resourceCulture);
+            }
+        }
+
+        internal static string ES_Stack_Trace_ {
+            get {
+                return ResourceManager.GetString("ES_Stack_Trace_", resourceCulture);
+            }
+        }
+
+        internal static string EU_delete {
+            get {
+                return ResourceManager.GetString("EU_delete", resourceCulture);
+            }
+        }
+
+        internal static string EV_is_not_authenticated {
+            get {
+                return ResourceManager.GetString("EV_is_not_authenticated", resourceCulture);
+            }
+        }
+
+        internal static string Ha_File {
+            get {
+                return ResourceManager.GetString("Ha_File", resourceCulture);
+            }
+        }
+
+        internal static string Ha_edf_EndTime {
+            get {
+                return ResourceManager.GetString("Ha_edf_EndTime", resourceCulture);
+            }
+        }
+
+        internal static string Ha_edf_StartTime {
+            get {
+                return ResourceManager.GetString("Ha_edf_StartTime", resourceCulture);
+            }
+        }
+
+        internal static string Log_DateTime_Format {
+            get {
+                return ResourceManager.GetString("Log_DateTime_Format", resourceCulture);
+            }
+        }
+
+        internal static string MA_export_sleep_study {
+            get {
+                return ResourceManager.GetString("MA_export_sleep_study", resourceCulture);
+            }
+        }
+
+        internal static string Report {
+            get {
+                return ResourceManager.GetString("Report", resourceCulture);
+            }
+        }
+
+        internal static string ReportPdfExtension {
+            get {
+                return ResourceManager.GetString("ReportPdfExtension", resourceCulture);
+            }
+        }
+
+        internal static string SN_s_ {
+            get {
+                return ResourceManager.GetString("SN_s_", resourceCulture);
+            }
+        }
+
+        internal static string Specialist_Input {
+            get {
+                return ResourceManager.GetString("Specialist_Input", resourceCulture);
+            }
+        }
+
+        internal static string StringZeroValue {
+            get {
+                return ResourceManager.GetString("StringZeroValue", resourceCulture);
+            }
+        }
+
+        internal static string Symbol126 {
+            get {
+                return ResourceManager.GetString("Symbol126", resourceCulture);
+            }
+        }
+
+        internal static string UserPasswordWithValue {
+            get {
+                return ResourceManager.GetString("UserPasswordWithValue", resourceCulture);
+            }
+        }
+
+        internal static string WebException {
+            get {
+                return ResourceManager.GetString("WebException", resourceCulture);
+            }
+        }
+
+        internal static string Web_Output {
+            get {
+                return ResourceManager.GetString("Web_Output", resourceCulture);
+            }
+        }
+
+        internal static string guidCase {
+            get {
+                return ResourceManager.GetString("guidCase", resourceCulture);
+            }
+        }
+
+        internal static System.Drawing.Bitmap greenlineCaption2 {
+            get {
+                return ((System.Drawing.Bitmap)(ResourceManager.GetObject("greenlineCaption2", resourceCulture)));
+            }
+        }
+
+        internal static System.Drawing.Bitmap oximeter_icon {
+            get {
+                return ((System.Drawing.Bitmap)(ResourceManager.GetObject("oximeter_icon", resourceCulture)));
+            }
+        }
+
+        internal static System.Drawing.Bitmap Warning {
+            get {
+                return ((System.Drawing.Bitmap)(ResourceManager.GetObject("Warning", resourceCulture)));
+            }
+        }
+
+        internal static System.Drawing.Bitmap Right {
+            get {
+                return ((System.Drawing.Bitmap)(ResourceManager.GetObject("Right", resourceCulture)));
+            }
+        }
+
+        internal static System.Drawing.Bitmap icon_crashed {
+            get {
+                return ((System.Drawing.Bitmap)(ResourceManager.GetObject("icon_crashed", resourceCulture)));
+            }
+        }
+
+        internal static System.Drawing.Bitmap icon_data_is_incomplete {
+            get {
+                return ((System.Drawing.Bitmap)(ResourceManager.GetObject("icon_data_is_incomplete", resourceCulture)));
+            }
+        }
+
+        internal static System.Drawing.Bitmap icon_have_transaction {
+            get {
+                return ((System.Drawing.Bitmap)(ResourceManager.GetObject("icon_have_transaction", resourceCulture)));
+            }
+        }
+
+        internal static System.Drawing.Bitmap icon_data_is_stored_on_server {
+            get {
+                return ((System.Drawing.Bitmap)(ResourceManager.GetObject("icon_data_is_stored_on_server", resourceCulture)));
+            }
+        }
     }
 }

@@ -1,0 +1,112 @@
+using System;
+using System.ComponentModel;
+using System.Windows.Forms;
+using SolroTia.UI;
+
+namespace SolroTia
+{
+    /// <summary>
+    /// The main window: the main view (wizard, device panel, stored cases) and the menu.
+    /// </summary>
+    public class frmMain : Form
+    {
+        private IContainer components = null;
+        private MenuStrip menuStrip1;
+        private ToolStripMenuItem fileMenu;
+        private ToolStripMenuItem settingsMenuItem;
+        private ToolStripMenuItem exitMenuItem;
+        private ucMain ucMain1;
+
+        public frmMain()
+        {
+            InitializeComponent();
+            Global.Main = ucMain1;
+        }
+
+        private void OnLoad(object sender, EventArgs e)
+        {
+            Global.Main.e();
+            Global.FillThePatientCombo(Global.GetPatientNameCombo());
+        }
+
+        private void OnSettingsClick(object sender, EventArgs e)
+        {
+            using (var settings = new frmSettings())
+            {
+                settings.ShowDialog(this);
+            }
+            Global.AppConfig = Global.InitializeConfiguration();
+        }
+
+        private void OnExitClick(object sender, EventArgs e)
+        {
+            Close();
+        }
+
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing && components != null)
+            {
+                components.Dispose();
+            }
+            base.Dispose(disposing);
+        }
+
+        private void InitializeComponent()
+        {
+            this.menuStrip1 = new System.Windows.Forms.MenuStrip();
+            this.fileMenu = new System.Windows.Forms.ToolStripMenuItem();
+            this.settingsMenuItem = new System.Windows.Forms.ToolStripMenuItem();
+            this.exitMenuItem = new System.Windows.Forms.ToolStripMenuItem();
+            this.ucMain1 = new SolroTia.UI.ucMain();
+            this.menuStrip1.SuspendLayout();
+            this.SuspendLayout();
+            // 
+            // menuStrip1
+            // 
+            this.menuStrip1.Items.AddRange(new System.Windows.Forms.ToolStripItem[] { this.fileMenu });
+            this.menuStrip1.Name = "menuStrip1";
+            this.menuStrip1.TabIndex = 0;
+            // 
+            // fileMenu
+            // 
+            this.fileMenu.DropDownItems.AddRange(new System.Windows.Forms.ToolStripItem[] { this.settingsMenuItem, this.exitMenuItem });
+            this.fileMenu.Name = "fileMenu";
+            this.fileMenu.Text = "&File";
+            // 
+            // settingsMenuItem
+            // 
+            this.settingsMenuItem.Name = "settingsMenuItem";
+            this.settingsMenuItem.Text = "&Settings...";
+            this.settingsMenuItem.Click += new System.EventHandler(this.OnSettingsClick);
+            // 
+            // exitMenuItem
+            // 
+            this.exitMenuItem.Name = "exitMenuItem";
+            this.exitMenuItem.Text = "E&xit";
+            this.exitMenuItem.Click += new System.EventHandler(this.OnExitClick);
+            // 
+            // ucMain1
+            // 
+            this.ucMain1.Dock = System.Windows.Forms.DockStyle.Fill;
+            this.ucMain1.Name = "ucMain1";
+            this.ucMain1.TabIndex = 1;
+            // 
+            // frmMain
+            // 
+            this.ClientSize = new System.Drawing.Size(1000, 764);
+            this.Controls.Add(this.ucMain1);
+            this.Controls.Add(this.menuStrip1);
+            this.Icon = global::My.Resources.Resources.icomon;
+            this.MainMenuStrip = this.menuStrip1;
+            this.Name = "frmMain";
+            this.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen;
+            this.Text = PatientConnectionResources.APPNAME;
+            this.Load += new System.EventHandler(this.OnLoad);
+            this.menuStrip1.ResumeLayout(false);
+            this.menuStrip1.PerformLayout();
+            this.ResumeLayout(false);
+            this.PerformLayout();
+        }
+    }
+}
