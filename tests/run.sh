@@ -7,13 +7,15 @@
 set -u
 cd "$(dirname "$0")/.."
 export MONO_IOMAP=all LANG=C
+# The program's data folder and the logs of 002 go under a folder of this run's own.
+export XDG_DATA_HOME=$(mktemp -d)
 gcc -shared -fPIC -O2 -o stubs/ftd2xx/libftd2xx.so stubs/ftd2xx/ftd2xx.c || exit 1
 dotnet build SolroTia.sln -nologo -v q || exit 1
 dotnet build stubs/ReportService -nologo -v q || exit 1
 export REPORT_SERVICE_DATA=$(mktemp -d)
 dotnet stubs/ReportService/bin/Debug/net10.0/ReportService.dll --port 5081 --data "$REPORT_SERVICE_DATA" > "$REPORT_SERVICE_DATA.log" 2>&1 &
 service=$!
-trap 'kill $service 2>/dev/null; rm -rf "$REPORT_SERVICE_DATA" "$REPORT_SERVICE_DATA.log"' EXIT
+trap 'kill $service 2>/dev/null; rm -rf "$REPORT_SERVICE_DATA" "$REPORT_SERVICE_DATA.log" "$XDG_DATA_HOME"' EXIT
 for _ in $(seq 100); do
   grep -q listening "$REPORT_SERVICE_DATA.log" && break
   sleep 0.2

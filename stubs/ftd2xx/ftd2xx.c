@@ -1,5 +1,5 @@
 /* Stand-in for the FTDI D2XX driver, the recording oximeter behind it and the kernel32/user32
- * calls of 002_AppOximetry, for runs and tests on this machine (Mono on Linux). Not the real
+ * calls of 002_AppOximetry and SolroTia, for runs and tests on this machine (Mono on Linux). Not the real
  * driver: no USB, no serial line; a single-threaded model of the device answers every write at
  * once from the recordings in a small text file.
  *
@@ -567,3 +567,12 @@ API int64_t PeekMessageA(NativeMessage m, int64_t window, int64_t min, int64_t m
 
 API int64_t TranslateMessage(NativeMessage m) { (void)m; return 0; }
 API int64_t DispatchMessageA(NativeMessage m) { (void)m; return 0; }
+
+/* SolroTia's second start asks the running copy's window to minimise (2) and restore (9); there
+ * is no window manager behind this stand-in, so the call only succeeds. */
+API int32_t ShowWindowAsync(intptr_t window, int32_t command)
+{
+    (void)window;
+    (void)command;
+    return 1;
+}
