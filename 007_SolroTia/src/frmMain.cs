@@ -1,6 +1,8 @@
 using System;
+using System.Collections.Generic;
 using System.ComponentModel;
 using System.Windows.Forms;
+using DalroLor;
 using SolroTia.UI;
 
 namespace SolroTia
@@ -16,6 +18,7 @@ namespace SolroTia
         private ToolStripMenuItem settingsMenuItem;
         private ToolStripMenuItem exitMenuItem;
         private ucMain ucMain1;
+        private Timer deviceTimer;
 
         public frmMain()
         {
@@ -27,6 +30,86 @@ namespace SolroTia
         {
             Global.Main.e();
             Global.FillThePatientCombo(Global.GetPatientNameCombo());
+            DetectDevice();
+            deviceTimer.Start();
+        }
+
+        private void OnDeviceTimerTick(object sender, EventArgs e)
+        {
+            DetectDevice();
+        }
+
+        /// <summary>
+        /// Keeps the device panel and the wizard on the first connected oximeter: with -dev the
+        /// test oximeter; otherwise the FTDI oximeters, then the serial ones. A device that stops
+        /// answering is shown as not connected. Nothing is asked of the device while it downloads.
+        /// </summary>
+        internal void DetectDevice()
+        {
+            if (Global.IsDeviceDownloading || (Global.CurrentOximeter != null && Global.CurrentOximeter.IsConnected))
+            {
+                return;
+            }
+            if (Global.CurrentOximeter != null)
+            {
+                Global.CurrentOximeter = null;
+                ucMain1.ucDevice1.IsConnected = false;
+                ucMain1.ucWizard1.Reload();
+            }
+            IOximeter device = FindOximeter();
+            if (device == null)
+            {
+                return;
+            }
+            Global.CurrentOximeter = device;
+            ucMain1.ucDevice1.IsConnected = true;
+            try
+            {
+                ucMain1.ucDevice1.DeviceName = device.Description;
+                ucMain1.ucDevice1.DeviceSerial = device.SerialNumber;
+            }
+            catch (NotImplementedException)
+            {
+                ucMain1.ucDevice1.DeviceSerial = string.Empty;
+            }
+            var serial = device as Oximetry.OximeterDevice;
+            if (serial != null)
+            {
+                // The serial oximeter lists its recordings once they are downloaded.
+                serial.RecordingsUpdated += (s, e) => BeginInvoke((Action)(() => { if (e.Recordings() == null && Global.CurrentOximeter == serial) LoadRecordings(serial); }));
+                serial.StartDevice();
+            }
+            else
+            {
+                LoadRecordings(device);
+            }
+        }
+
+        private void LoadRecordings(IOximeter device)
+        {
+            ucMain1.ucWizard1.Reload();
+            ucMain1.ucWizard1.AddRecording(device.GetRecordings() ?? new List<IOximeterRecording>());
+            ucMain1.ucWizard1.LoadRecordingsMatchingCriteria(device);
+        }
+
+        private static IOximeter FindOximeter()
+        {
+            if (Global.DevMode)
+            {
+                return new TestOximeter();
+            }
+            var finders = new Func<List<IOximeter>>[] { App.Oximetry.OximeterDevice.FindOximeters, () => new Oximetry.OximeterDevice().LoadOximeters() };
+            foreach (Func<List<IOximeter>> find in finders)
+            {
+                foreach (IOximeter device in find())
+                {
+                    if (device.IsConnected)
+                    {
+                        return device;
+                    }
+                }
+            }
+            return null;
         }
 
         private void OnSettingsClick(object sender, EventArgs e)
@@ -59,6 +142,8 @@ namespace SolroTia
             this.settingsMenuItem = new System.Windows.Forms.ToolStripMenuItem();
             this.exitMenuItem = new System.Windows.Forms.ToolStripMenuItem();
             this.ucMain1 = new SolroTia.UI.ucMain();
+            this.components = new System.ComponentModel.Container();
+            this.deviceTimer = new System.Windows.Forms.Timer(this.components);
             this.menuStrip1.SuspendLayout();
             this.SuspendLayout();
             // 
@@ -91,6 +176,11 @@ namespace SolroTia
             this.ucMain1.Dock = System.Windows.Forms.DockStyle.Fill;
             this.ucMain1.Name = "ucMain1";
             this.ucMain1.TabIndex = 1;
+            // 
+            // deviceTimer
+            // 
+            this.deviceTimer.Interval = 2500;
+            this.deviceTimer.Tick += new System.EventHandler(this.OnDeviceTimerTick);
             // 
             // frmMain
             // 

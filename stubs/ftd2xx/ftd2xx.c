@@ -24,7 +24,7 @@
 enum { FT_OK = 0, FT_INVALID_HANDLE = 1, FT_DEVICE_NOT_FOUND = 2, FT_INVALID_PARAMETER = 6 };
 enum { ACK = 0x06, EOT = 0x04, NAK = 0x15 };
 enum { MAX_DEV = 16, MAX_REC = 64, MAX_EVENTS = 64, QUEUE_SIZE = 4096 };
-enum { MAIN_PACKET = 64, WAVE_PACKET = 256 };
+enum { MAIN_PACKET = 256, WAVE_PACKET = 256 };
 enum { FT_BASE = 0x1000, EVENT_BASE = 0x200, WAIT_TIMEOUT = 258 };
 enum { IDLE, START, PACKET, SUM };        /* transfer state: header sent / packet / checksum */
 

@@ -32,8 +32,8 @@ Public Class DeviceTests
     Public Sub ListsTheRecordingsOfTheDirectory()
         Dim recordings = Oximeters(0).GetRecordings()
 
-        Assert.Equal({#3/2/2024 1:00:00 AM#, #3/1/2024 10:15:00 PM#}, recordings.Select(Function(r) r.StartTime))
-        Assert.Equal({#3/2/2024 1:00:24 AM#, #3/1/2024 10:15:16 PM#}, recordings.Select(Function(r) r.EndTime))
+        Assert.Equal({#3/2/2024 1:00:00 AM#, #3/1/2024 10:15:00 PM#, #3/2/2024 6:00:00 AM#}, recordings.Select(Function(r) r.StartTime))
+        Assert.Equal({#3/2/2024 1:00:24 AM#, #3/1/2024 10:15:16 PM#, #3/2/2024 6:01:36 AM#}, recordings.Select(Function(r) r.EndTime))
     End Sub
 
     <Fact>

@@ -698,7 +698,7 @@ namespace SolroTia.UI
                     MessageBox.Show("You can only download up to 24 hours of data at once\n" + 
                         "Your selected range, from " + downloadList[0].StartTime.ToString("yyyy/MM/dd hh:mm:ss tt") + " to " +
                         downloadList[downloadList.Count - 1].EndTime.ToString("yyyy/MM/dd hh:mm:ss tt") + ", comes to " +
-                        downloadList.Count + " hours.");
+                        Math.Round(ts.TotalHours, 1) + " hours.");
                     return false;
                 }
                 return true;
