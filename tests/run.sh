@@ -7,8 +7,13 @@
 set -u
 cd "$(dirname "$0")/.."
 export MONO_IOMAP=all LANG=C
-# The program's data folder and the logs of 002 go under a folder of this run's own.
+# The program's data folder, the logs of 002 and the desktop (where the tests export) go under
+# a folder of this run's own.
 export XDG_DATA_HOME=$(mktemp -d)
+export XDG_DESKTOP_DIR=$XDG_DATA_HOME/Desktop
+mkdir -p "$XDG_DESKTOP_DIR"
+# The desktop's opener is the tests' stand-in, which records what it is asked to open.
+export PATH="$PWD/tests/SolroTia.Tests:$PATH" XDG_OPEN_LOG=$XDG_DATA_HOME/opened
 gcc -shared -fPIC -O2 -o stubs/ftd2xx/libftd2xx.so stubs/ftd2xx/ftd2xx.c || exit 1
 dotnet build SolroTia.sln -nologo -v q || exit 1
 dotnet build stubs/ReportService -nologo -v q || exit 1
@@ -24,7 +29,12 @@ runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tool
 passed=0
 failed=0
 for dll in tests/*/bin/Debug/net48/*.Tests.dll; do
-  out=$(xvfb-run -a mono "$runner" "$dll" -noshadow 2>&1)
+  # The runner runs beside the test assembly, in its own application domain, with the test
+  # assembly's configuration as its own: the program reads its configuration that way.
+  dir=$(dirname "$dll")
+  cp "$(dirname "$runner")"/xunit.* "$dir/"
+  cp "$dll.config" "$dir/xunit.console.exe.config"
+  out=$(xvfb-run -a mono "$dir/xunit.console.exe" "$dll" -noshadow -noappdomain 2>&1)
   echo "$out"
   summary=$(grep -oE "Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+, Skipped: [0-9]+" <<<"$out" | tail -1)
   if [ -z "$summary" ]; then

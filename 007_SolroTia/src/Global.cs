@@ -630,8 +630,24 @@ namespace SolroTia
                 envToUse = PatientConnectionResources.SLEEP_AIR_CONFIGURATION_REMOTE_DESKTOP_FILES;
             }
 
-            Process.Start(envToUse);
+            OpenWithShell(envToUse);
 
+        }
+
+        /// <summary>
+        /// Opens a document or folder with the desktop's program for it. Mono's Process.Start
+        /// does not hand a document to the desktop, so on Linux xdg-open does.
+        /// </summary>
+        public static void OpenWithShell(string path)
+        {
+            if (Environment.OSVersion.Platform == PlatformID.Unix)
+            {
+                Process.Start(new ProcessStartInfo("xdg-open", "\"" + path + "\"") { UseShellExecute = false });
+            }
+            else
+            {
+                Process.Start(path);
+            }
         }
 
         public static class Constants

@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Generic;
-using System.Configuration;
 using System.IO;
 using System.Linq;
 using System.Reflection;
@@ -9,20 +8,25 @@ using SolroTia;
 
 namespace SolroTiaTests {
     /// <summary>
-    /// The program's state for its tests: its service at the stand-in that tests/run.sh starts,
-    /// its settings, and the dialogs it opens.
+    /// The program's state for its tests: its settings and the dialogs it opens; its services
+    /// are the stand-in that tests/run.sh starts, at the addresses of the test configuration.
     /// </summary>
     static class TestProgram {
         /// <summary>
-        /// Inside xunit's application domain Mono's settings provider does not read the test
-        /// assembly's config file, so the SOAP URL is read from that section here, before any
-        /// proxy is made.
+        /// The data folder and the log, as the program makes them when it starts.
         /// </summary>
         static TestProgram() {
-            var section = (ClientSettingsSection)ConfigurationManager.GetSection("applicationSettings/PatientSafety_Services.PatientSafety.My.MySettings");
-            string url = section.Settings.Get("PatientSafety_Services_PatientSafety_Service").Value.ValueXml.InnerText;
-            Global.WebServices.Url = url;
             Directory.CreateDirectory(Global.AppDataPath);
+            Log.ClearLog();
+        }
+
+        /// <summary>
+        /// What the desktop was asked to open: the xdg-open that tests/run.sh puts first on the
+        /// PATH writes it to the file XDG_OPEN_LOG names.
+        /// </summary>
+        public static string[] OpenedFiles() {
+            string log = Environment.GetEnvironmentVariable("XDG_OPEN_LOG");
+            return File.Exists(log) ? File.ReadAllLines(log) : new string[0];
         }
 
         public static readonly string SettingsFile = Global.AppDataPath + PatientConnectionResources.LOCAL_CONFIG_FILENAME;
@@ -31,6 +35,21 @@ namespace SolroTiaTests {
         public static void Configure(string login, string password) {
             Global.AppConfig = new AppConfiguration { Login = login, Password = password, DefaultOrganization_ID = 1 };
             Global.SaveAppConfiguration(Global.AppConfig);
+        }
+
+        /// <summary>The case was uploaded, its EDF is beside it and its report PDF where its row looks.</summary>
+        public static void AssertSent(KeyValuePair<string, PatientSafety.SleepTransactionData> stored) {
+            var data = stored.Value;
+            Xunit.Assert.NotEqual(DateTime.MinValue, data.UploadedLastDateTime);
+            Xunit.Assert.Contains(data.GuidCase, ServiceStore());
+            Xunit.Assert.True(File.Exists(Path.ChangeExtension(stored.Key, PatientConnectionResources.EXTENSION_EDF)));
+            Xunit.Assert.StartsWith("%PDF", File.ReadAllText(ReportFile(data)));
+        }
+
+        /// <summary>Where a case's report PDF is kept.</summary>
+        public static string ReportFile(PatientSafety.SleepTransactionData data) {
+            return Global.AppDataPath + data.StartTime.ToString(My.Resources.Resources.Ha_edf_StartTime)
+                + data.EndTime.ToString(My.Resources.Resources.Ha_edf_EndTime) + data.GuidCase + My.Resources.Resources.ReportPdfExtension;
         }
 
         public static string ServiceStore() {
@@ -46,10 +65,11 @@ namespace SolroTiaTests {
         }
 
         /// <summary>
-        /// Answers every dialog the action opens: the first text box gets the answer, OK is
-        /// clicked (or the dialog closed), and each dialog's caption and labels are kept.
+        /// Answers every dialog the action opens: the first text box gets the answer, a folder
+        /// picker its first folder (the desktop), the button is clicked (or the dialog closed),
+        /// and each dialog's caption and labels are kept.
         /// </summary>
-        public static List<string> Answering(string answer, Action action) {
+        public static List<string> Answering(string answer, Action action, string button = "OK") {
             var texts = new List<string>();
             var answerer = new Timer { Interval = 200 };
             answerer.Tick += (sender, e) => {
@@ -59,7 +79,10 @@ namespace SolroTiaTests {
                     var box = controls.OfType<TextBox>().FirstOrDefault();
                     if (box != null)
                         box.Text = answer;
-                    var ok = controls.OfType<Button>().FirstOrDefault(b => b.Text.Replace("&", "") == "OK");
+                    var folders = controls.OfType<TreeView>().FirstOrDefault();
+                    if (folders != null)
+                        folders.SelectedNode = folders.Nodes[0];
+                    var ok = controls.OfType<Button>().FirstOrDefault(b => b.Text.Replace("&", "") == button);
                     if (ok != null)
                         ok.PerformClick();
                     else

@@ -65,16 +65,6 @@ namespace SolroTiaTests {
             return Global.GetStoredCases().Single(c => c.Value.Patient != null && c.Value.Patient.NameFirst == firstName);
         }
 
-        /// <summary>The case was uploaded, its EDF is beside it and its report PDF where its row looks.</summary>
-        static void AssertSent(KeyValuePair<string, SleepTransactionData> stored) {
-            var data = stored.Value;
-            Assert.NotEqual(DateTime.MinValue, data.UploadedLastDateTime);
-            Assert.Contains(data.GuidCase, TestProgram.ServiceStore());
-            Assert.True(File.Exists(Path.ChangeExtension(stored.Key, PatientConnectionResources.EXTENSION_EDF)));
-            Assert.StartsWith("%PDF", File.ReadAllText(Global.AppDataPath + data.StartTime.ToString(My.Resources.Resources.Ha_edf_StartTime)
-                + data.EndTime.ToString(My.Resources.Resources.Ha_edf_EndTime) + data.GuidCase + My.Resources.Resources.ReportPdfExtension));
-        }
-
         [Fact]
         public void TheDevicePanelShowsTheConnectedOximeterAndItsRecordingsReachTheWizard() {
             using (var window = MainWindow()) {
@@ -165,7 +155,7 @@ namespace SolroTiaTests {
                 Assert.Empty(downloaded);
                 var stored = StoredCase("Dora");
                 Assert.Equal(new DateTime(2024, 3, 2, 6, 0, 0), stored.Value.StartTime);
-                AssertSent(stored);
+                TestProgram.AssertSent(stored);
                 Assert.True(study.IsProgressComplete());
                 Assert.Single(noneTicked);
                 Assert.NotEmpty(signedOut);
@@ -188,7 +178,7 @@ namespace SolroTiaTests {
 
                 var stored = StoredCase("Alma");
                 Assert.Equal(new[] { new DateTime(2024, 3, 1, 22, 15, 0), new DateTime(2024, 3, 2, 1, 0, 24) }, new[] { stored.Value.StartTime, stored.Value.EndTime });
-                AssertSent(stored);
+                TestProgram.AssertSent(stored);
                 Assert.Single(tooLong);
             }
         }
@@ -218,7 +208,7 @@ namespace SolroTiaTests {
             Assert.Equal(new[] { "Airflow", "CAN1", "POS", "Pulse", "Erect" }, multiFlow.Select(s => s.Label));
             Assert.Equal(new[] { "SPO2", "Pulse", "POS", "Chest", "LEGR" }, generic.Select(s => s.Label));
             Assert.All(generic, s => Assert.Equal(new float[] { 0, 20, -32768, 32767 }, new[] { s.PhysicalMinimum, s.PhysicalMaximum, s.DigitalMinimum, s.DigitalMaximum }));
-            AssertSent(Global.GetStoredCases().Single(c => c.Key == sent));
+            TestProgram.AssertSent(Global.GetStoredCases().Single(c => c.Key == sent));
         }
     }
 }

@@ -1,20 +1,8 @@
 ''' <summary>
 ''' The SOAP proxy against the report service stand-in that tests/run.sh starts, at the URL
-''' that App.config sets as the program's config file does.
+''' that App.config sets, as the program's config file does.
 ''' </summary>
 Public Class ServiceTests
-
-    ''' <summary>
-    ''' Inside xunit's application domain Mono's settings provider does not read the test
-    ''' assembly's config file, so the URL is read from the same section here, before any proxy
-    ''' is made (after that the section no longer reads).
-    ''' </summary>
-    Private Shared ReadOnly ServiceUrl As String = CType(ConfigurationManager.GetSection("applicationSettings/PatientSafety_Services.PatientSafety.My.MySettings"), ClientSettingsSection) _
-        .Settings.Get("PatientSafety_Services_PatientSafety_Service").Value.ValueXml.InnerText
-
-    Private Shared Function NewProxy() As Service
-        Return New Service() With {.Url = ServiceUrl}
-    End Function
 
     ''' <summary>The stand-in's store, as it writes it to its data folder.</summary>
     Private Shared Function StoredData() As String
@@ -23,7 +11,7 @@ Public Class ServiceTests
 
     <Fact>
     Public Sub AuthenticateAcceptsOnlyTheRightPassword()
-        Dim proxy = NewProxy()
+        Dim proxy = New Service()
 
         Assert.True(proxy.Authenticate("demo", "demo123", "1.0.0.0"))
         Assert.False(proxy.Authenticate("demo", "wrong", "1.0.0.0"))
@@ -31,7 +19,7 @@ Public Class ServiceTests
 
     <Fact>
     Public Sub UserByEmailFindsThePhysicianOrNothing()
-        Dim proxy = NewProxy()
+        Dim proxy = New Service()
 
         Dim physician = proxy.UserByEmail("SMITH@north.example.org")
 
@@ -42,7 +30,7 @@ Public Class ServiceTests
 
     <Fact>
     Public Sub ReportExceptionAndResetAreRecorded()
-        Dim proxy = NewProxy()
+        Dim proxy = New Service()
         Dim marker = Guid.NewGuid().ToString()
 
         proxy.ReportException("trace " & marker, "demo", Date.Now, "desk-1", "not detected")
@@ -55,7 +43,7 @@ Public Class ServiceTests
 
     <Fact>
     Public Sub GetNPIBySearchNameFindsPhysiciansByNameAndState()
-        Dim result = NewProxy().GetNPIBySearchName("s", Nothing, "ny", Nothing, 10)
+        Dim result = New Service().GetNPIBySearchName("s", Nothing, "ny", Nothing, 10)
 
         Assert.Equal(1, result.TotalCount)
         Assert.Equal({"1497758544", "Smith", "NY"}, {result.ReturnedList(0).NPI, result.ReturnedList(0).ProviderLastName, result.ReturnedList(0).ProviderPracticeState})
@@ -63,7 +51,7 @@ Public Class ServiceTests
 
     <Fact>
     Public Sub AFaultRaisesSoapException()
-        Dim fault = Assert.Throws(Of SoapException)(Function() NewProxy().UserByEmail(Nothing))
+        Dim fault = Assert.Throws(Of SoapException)(Function() New Service().UserByEmail(Nothing))
 
         Assert.Equal("email is required", fault.Message)
     End Sub

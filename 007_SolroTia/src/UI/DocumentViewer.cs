@@ -1,5 +1,8 @@
+using System;
 using System.ComponentModel;
+using System.Linq;
 using System.Windows.Forms;
+using PatientSafety;
 
 namespace SolroTia.UI
 {
@@ -16,8 +19,51 @@ namespace SolroTia.UI
             InitializeComponent();
         }
 
+        /// <summary>
+        /// A row for every case in the data folder, in the state its data implies: one sent shows
+        /// its report, any other what it lacks.
+        /// </summary>
         public void CreatePatientRecordControls()
         {
+            rowsPanel.SuspendLayout();
+            foreach (Control row in rowsPanel.Controls.Cast<Control>().ToList())
+            {
+                row.Dispose();
+            }
+            foreach (var stored in Global.GetStoredCases())
+            {
+                var row = new ucSleepStudySmallIconView { Dock = DockStyle.Top };
+                row.OnEditPatientEvent += OnEditPatient;
+                rowsPanel.Controls.Add(row);
+                if (stored.Value.UploadedLastDateTime != DateTime.MinValue)
+                {
+                    row.ImportSleepStudy(stored);
+                }
+                else
+                {
+                    row.OpenSleepStudy(stored.Value, stored.Key);
+                }
+            }
+            rowsPanel.ResumeLayout();
+        }
+
+        /// <summary>
+        /// The row's case becomes the current case, shown in the wizard.
+        /// </summary>
+        private void OnEditPatient(ucPatientSleepStudy.EditPatientEventArgs e)
+        {
+            var data = (SleepTransactionData)Global.DeserializeObject(Global.GetSerializedObject(e.FilePath), typeof(SleepTransactionData));
+            data.Id_Organization = Global.AppConfig.DefaultOrganization_ID;
+            Global.SleepTransactionData = data;
+            Global.studyedffilepath = e.FilePath;
+            ucWizard wizard = Global.Main.ucWizard1;
+            wizard.DoFirePatientIdentifierTextChanged = false;
+            wizard.txtPFname.Text = data.Patient.NameFirst;
+            wizard.txtPLname.Text = data.Patient.NameLast;
+            wizard.txtPid.Text = data.Patient.RequestNumber;
+            wizard.DoFirePatientIdentifierTextChanged = true;
+            Global.ScreenState.Current = ScreenStates.ImportWizard;
+            Global.ScreenState.Refresh();
         }
 
         protected override void Dispose(bool disposing)

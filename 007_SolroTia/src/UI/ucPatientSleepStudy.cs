@@ -714,7 +714,7 @@ namespace SolroTia.UI
         public void DeleteSleepStudy()
         {
             string ss = "Do you want to delete a patient sleep study of " +
-                        this.TransactionData.Patient.NameLast +
+                        this.TransactionData.Patient?.NameLast +
                         "'s \nwith the starting time of " + this.TransactionData.StartTime.ToString("yyyy/MM/dd hh:mm:ss tt");
 
             MsgBoxResult result = Microsoft.VisualBasic.Interaction.MsgBox(

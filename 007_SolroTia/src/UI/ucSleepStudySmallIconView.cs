@@ -238,7 +238,7 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
 			sleepStudyReviewForm.pdfFileName = Global.AppDataPath + sleepStudyReviewForm.transaction.StartTime.ToString(Resources.Ha_edf_StartTime) + sleepStudyReviewForm.transaction.EndTime.ToString(Resources.Ha_edf_EndTime) + sleepStudyReviewForm.transaction.GuidCase.ToString() + Resources.ReportPdfExtension;
 			if (new FileInfo(sleepStudyReviewForm.pdfFileName).Exists)
 			{
-				Process.Start(sleepStudyReviewForm.pdfFileName);
+				Global.OpenWithShell(sleepStudyReviewForm.pdfFileName);
 			}
 			else
 			{
@@ -275,7 +275,6 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
 
 	private void contextMenu_Opening(object sender, CancelEventArgs e)
 	{
-		contextMenu.Show();
 	}
 
 	protected override void Dispose(bool disposing)
@@ -427,7 +426,7 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
                     fileStream.Write(pdf, 0, pdf.Length);
                 }
                 Log.AddNewLogEntry(Resources.CreatedPdf + pdfFileName);
-                Process.Start(pdfFileName);
+                Global.OpenWithShell(pdfFileName);
             }
             catch (WebException ex)
             {
