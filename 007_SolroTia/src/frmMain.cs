@@ -184,7 +184,7 @@ namespace SolroTia
             // 
             // frmMain
             // 
-            this.ClientSize = new System.Drawing.Size(1000, 764);
+            this.ClientSize = new System.Drawing.Size(1300, 764);
             this.Controls.Add(this.ucMain1);
             this.Controls.Add(this.menuStrip1);
             this.Icon = global::My.Resources.Resources.icomon;

@@ -71,8 +71,8 @@ namespace SolroTia.UI
             this.splitContainer1.Panel1.Controls.Add(this.ucDevice1);
             this.splitContainer1.Panel2.Controls.Add(this.documentViewer1);
             this.splitContainer1.Panel2.Controls.Add(this.patientCombo);
-            this.splitContainer1.Size = new System.Drawing.Size(1000, 740);
-            this.splitContainer1.SplitterDistance = 680;
+            this.splitContainer1.Size = new System.Drawing.Size(1300, 740);
+            this.splitContainer1.SplitterDistance = 672;
             this.splitContainer1.TabIndex = 0;
             // 
             // ucDevice1
@@ -106,7 +106,7 @@ namespace SolroTia.UI
             // 
             this.Controls.Add(this.splitContainer1);
             this.Name = "ucMain";
-            this.Size = new System.Drawing.Size(1000, 740);
+            this.Size = new System.Drawing.Size(1300, 740);
             this.splitContainer1.Panel1.ResumeLayout(false);
             this.splitContainer1.Panel2.ResumeLayout(false);
             ((System.ComponentModel.ISupportInitialize)(this.splitContainer1)).EndInit();
