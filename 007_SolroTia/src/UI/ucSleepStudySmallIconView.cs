@@ -64,7 +64,7 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
                 contextMenu.Items[1].Visible = false;
                 patientPicture.Image = Resources.icon_data_is_incomplete;
                 patientLink.Text = Resources.Specialist_Input;
-                // Remove before add so repeated AddRecord calls on one control leave exactly one
+                // Remove before add so repeated OpenSleepStudy calls on one control leave exactly one
                 // handler attached.
                 patientLink.Click -= Link_MouseClick;
                 patientLink.Click += Link_MouseClick;
@@ -170,7 +170,7 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
 
 	private void dataLink_MouseClick(object sender, EventArgs e)
 	{
-		// The caption doubles as the action selector: AddRecord sets it from the same resource
+		// The caption doubles as the action selector: OpenSleepStudy sets it from the same resource
 		// strings compared here, so editing one of those strings changes both the label and which
 		// branch runs.
 		if (dataLink.Text == Resources.EU_delete)

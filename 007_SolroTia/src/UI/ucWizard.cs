@@ -892,7 +892,7 @@ namespace SolroTia.UI
             else
             {
                 // In the all-recordings view, every selected recording is merged into a single
-                // study. Nothing is written when none is selected or IsStudyEdfValid rejects them.
+                // study. Nothing is written when none is selected or CheckDownloadRange rejects them.
                 SleepStudy singleSleepStudy = new SleepStudy();
 
                 foreach (Control control in panelSleepStudyRecordings.Controls)
