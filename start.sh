@@ -14,16 +14,23 @@ log=$(mktemp)
 dotnet stubs/ReportService/bin/Debug/net10.0/ReportService.dll --port 5080 --data "$data" > "$log" 2>&1 &
 service=$!
 config=$(mktemp)
-trap 'kill $service 2>/dev/null; rm -f "$log" "$config"' EXIT
+trap 'kill $service 2>/dev/null || true; rm -f "$log" "$config"' EXIT
 for _ in $(seq 100); do
   grep -q listening "$log" && break
+  # A service already running on the port (another start's) serves this copy too.
+  kill -0 $service 2>/dev/null || break
   sleep 0.2
 done
 app=007_SolroTia/src/bin/Debug/net48
-cp stubs/ftd2xx/libftd2xx.so stubs/ftd2xx/AppOximetry.dll.config stubs/ftd2xx/recordings.txt "$app/"
+# Copies a file that differs, replacing it rather than writing into the one that a running copy
+# holds open; an unchanged one stays, so the running copy keeps its name.
+place() { cmp -s "$1" "$2" || cp --remove-destination "$1" "$2"; }
+for file in libftd2xx.so AppOximetry.dll.config recordings.txt; do
+  place stubs/ftd2xx/$file "$app/$file"
+done
 # Mono's own configuration with the stand-in's map added.
 { grep -v '</configuration>' /etc/mono/config; cat stubs/ftd2xx/mono.config; echo '</configuration>'; } > "$config"
 # Mono names another process after its executable, so the runtime runs under the program's
 # name, as the program looks for its other copies by it.
-cp "$(readlink -f "$(command -v mono)")" "$app/SolroTia"
+place "$(readlink -f "$(command -v mono)")" "$app/SolroTia"
 MONO_CONFIG="$config" "$app/SolroTia" "$app/SolroTia.exe" "$@"

@@ -70,6 +70,18 @@ namespace SolroTiaTests {
             TestProgram.Call(row, handler, row, EventArgs.Empty);
         }
 
+        /// <summary>
+        /// A click on a row's link as Windows Forms delivers it: the link's own mouse down, then
+        /// its click, then its own mouse up.
+        /// </summary>
+        static void Press(ucSleepStudySmallIconView row, string link) {
+            var label = TestProgram.Field<LinkLabel>(row, link);
+            var at = new MouseEventArgs(MouseButtons.Left, 1, label.Width / 2, label.Height / 2, 0);
+            TestProgram.Call(label, "OnMouseDown", at);
+            TestProgram.Call(label, "OnClick", at);
+            TestProgram.Call(label, "OnMouseUp", at);
+        }
+
         static void WaitFor(Func<bool> done) {
             for (int i = 0; i < 100 && !done(); i++) {
                 Application.DoEvents();
@@ -130,7 +142,7 @@ namespace SolroTiaTests {
         public void SendingAStoredCaseUploadsItsEdfAndFetchesItsReport() {
             string file = StoreCase("Sid", Start);
 
-            Click(Row(file), "dataLink_MouseClick");
+            Press(Row(file), "dataLink");
 
             TestProgram.AssertSent(Global.GetStoredCases().Single(c => c.Key == file));
         }
@@ -139,7 +151,7 @@ namespace SolroTiaTests {
         public void AnIncompleteCaseResumesAsTheCurrentCase() {
             string file = StoreCase("Rue", DateTime.MinValue);
 
-            Click(Row(file), "dataLink_MouseClick");
+            Press(Row(file), "dataLink");
             string resumed = Global.studyedffilepath, name = Global.SleepTransactionData.Patient.NameFirst;
             Click(Row(file), "Link_MouseClick");
 

@@ -26,9 +26,12 @@ namespace SolroTia.UI
         public void CreatePatientRecordControls()
         {
             rowsPanel.SuspendLayout();
-            foreach (Control row in rowsPanel.Controls.Cast<Control>().ToList())
+            var oldRows = rowsPanel.Controls.Cast<Control>().ToList();
+            rowsPanel.Controls.Clear();
+            // A row's own link click may have called this: the rows go once that click has finished.
+            if (oldRows.Count > 0)
             {
-                row.Dispose();
+                BeginInvoke(new Action(() => oldRows.ForEach(row => row.Dispose())));
             }
             foreach (var stored in Global.GetStoredCases())
             {
