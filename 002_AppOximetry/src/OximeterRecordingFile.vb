@@ -183,7 +183,7 @@ Public Class OximeterRecordingFile
             numberOfStatesInCurrentSegment = numberOfStatesInCurrentSegment + 1
 
             ' LOX carries the third byte and is passed as the pulse value to both the status
-            ' code and the PulseRate signal. The fourth byte becomes a one-character status,
+            ' code and the Pulse signal. The fourth byte becomes a one-character status,
             ' and a zero byte maps to an empty status.
             GetSignalBySignalType(OximeterSignalType.OximetryArtifact).Samples.Add(InterpretOximeterRecordingStatusCodeInteger(SpO2, LOX, IIf(pulse = 0, String.Empty, Chr(pulse))))
             GetSignalBySignalType(OximeterSignalType.SpO2).Samples.Add(SpO2)

@@ -9,19 +9,15 @@ namespace App.Sync
     /// <summary>One stored frame of the device, as received, or the way its request failed.</summary>
     public class RecordFrame
     {
-        private int index;
-        public int Index() { return index; }
-
         private byte[] data;
         public byte[] Data() { return data; }
 
         private PollState state;
-        public PollState State() { return state; }
 
         public bool IsValid() { return state == PollState.Idle; }
 
-        public RecordFrame(int frameIndex, byte[] frame) { index = frameIndex; data = frame; state = PollState.Idle; }
+        public RecordFrame(int frameIndex, byte[] frame) { data = frame; state = PollState.Idle; }
 
-        public RecordFrame(int frameIndex, PollState errorState) { index = frameIndex; data = new byte[0]; state = errorState; }
+        public RecordFrame(int frameIndex, PollState errorState) { data = new byte[0]; state = errorState; }
     }
 }

@@ -95,8 +95,6 @@ namespace App.Sync
 
         public void AddFailedHandler(EventHandler<FaultEventArgs> handler) { failed = (EventHandler<FaultEventArgs>)Delegate.Combine(failed, handler); }
 
-        public void RemoveFailedHandler(EventHandler<FaultEventArgs> handler) { failed = (EventHandler<FaultEventArgs>)Delegate.Remove(failed, handler); }
-
         protected override void OnReply(byte[] body) { Raise(new FaultEventArgs()); }
 
         protected override void OnFailure(Exception error) { Raise(new FaultEventArgs(error)); }

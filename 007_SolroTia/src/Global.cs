@@ -700,15 +700,18 @@ namespace SolroTia
         }
 
         /// <summary>
+        /// The vendor's public key, which signs the licence files.
+        /// </summary>
+        private const string LicencePublicKey = "<RSAKeyValue><Modulus>sci5s3crivvrw2H+KBwdV6WSzGyOflJeaq+Dlu/GcGfTslkAMpFQN8omoYpFd4cMkezz/LpoFykvFyQLCLm/OwkTE8nRjvyBFQpi4WrEm4keuhPIJasR7gyQcYlsacqmh2aBq5tuslyUsCklotExKbjrevX9gBjNqN2+LYNC7RTZ5igcupJdrSkw6sv/ODxs4BhaYGxWJkbvmccEhP4orT6HEz8p1DTJdvZTns0BQB+x8IWdBMxpqmVJNMR/j36B9dV4VMe2PLaZQ2OvW0qx8gCcYBR4vC/AryNKaG17DG9+Pd2p6XCja9/NcYtXwRt9Wj7JYzMH9RI+6UIYXQhD/Q==</Modulus><Exponent>AQAB</Exponent></RSAKeyValue>";
+
+        /// <summary>
         /// True only with a licence file in the data folder (its text on the first line, the
-        /// Base64 RSA-SHA256 signature on the second) that the vendor's public key, as XML in the
-        /// setting LicensePublicKey, verifies.
+        /// Base64 RSA-SHA256 signature on the second) that the vendor's public key verifies.
         /// </summary>
         public static bool IsMedicalDeviceLicensed()
         {
-            string publicKey = ConfigurationManager.AppSettings["LicensePublicKey"];
             string licencePath = AppDataPath + "license.key";
-            if (string.IsNullOrEmpty(publicKey) || !File.Exists(licencePath))
+            if (!File.Exists(licencePath))
             {
                 return false;
             }
@@ -717,7 +720,7 @@ namespace SolroTia
                 string[] licence = File.ReadAllLines(licencePath);
                 using (var rsa = new RSACryptoServiceProvider())
                 {
-                    rsa.FromXmlString(publicKey);
+                    rsa.FromXmlString(LicencePublicKey);
                     return rsa.VerifyData(Encoding.UTF8.GetBytes(licence[0]), new SHA256CryptoServiceProvider(), Convert.FromBase64String(licence[1]));
                 }
             }

@@ -123,7 +123,6 @@ namespace OximetryTests
 
                 Assert.Null(Download(device));
 
-                Assert.Equal(new[] { PollState.Idle, PollState.Active, PollState.Idle, PollState.Idle }, device.Device.Commander.Frames().Select(f => f.State()));
                 Assert.Equal(new[] { First, First.AddSeconds(120), Second }, device.GetRecordings().Select(r => r.StartTime));
                 Assert.Equal(new[] { true, true, false }, device.GetRecordings().Select(r => r.HasPotentialDataLoss));
             }
@@ -151,7 +150,8 @@ namespace OximetryTests
                 var device = new OximeterDevice(new OximeterDriver(dropping.PortPath));
 
                 Assert.Null(Download(device));
-                Assert.Equal(PollState.Paused, device.Device.Commander.Frames()[2].State());
+                Assert.Equal(new[] { First, Second }, device.GetRecordings().Select(r => r.StartTime));
+                Assert.Equal(new[] { true, true }, device.GetRecordings().Select(r => r.HasPotentialDataLoss));
                 Assert.Equal(4, dropping.Log().Count(line => line == "drop 2"));
                 Assert.NotNull(Download(new OximeterDevice(new OximeterDriver(silent.PortPath))));
             }

@@ -4,6 +4,8 @@ using System.Configuration;
 using System.IO;
 using System.Linq;
 using System.Reflection;
+using System.Security.Cryptography;
+using System.Text;
 using System.Threading;
 using System.Windows.Forms;
 using SolroTia;
@@ -96,6 +98,23 @@ namespace SolroTiaTests {
             }
             Global.AppConfig = null;
             Assert.Equal("demo", Global.InitializeConfiguration().Login);
+        }
+
+        [Fact]
+        public void TheLicenceCheckRefusesNoLicenceFileAndALicenceSignedByAnotherKey() {
+            string licencePath = Global.AppDataPath + "license.key";
+            File.Delete(licencePath);
+            bool withoutFile = Global.IsMedicalDeviceLicensed();
+            using (var otherKey = new RSACryptoServiceProvider(2048)) {
+                string text = "SolroTia";
+                File.WriteAllLines(licencePath, new[] { text, Convert.ToBase64String(otherKey.SignData(Encoding.UTF8.GetBytes(text), new SHA256CryptoServiceProvider())) });
+            }
+            try {
+                Assert.False(withoutFile);
+                Assert.False(Global.IsMedicalDeviceLicensed());
+            } finally {
+                File.Delete(licencePath);
+            }
         }
 
         [Fact]

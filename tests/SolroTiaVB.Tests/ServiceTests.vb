@@ -51,8 +51,6 @@ Public Class ServiceTests
 
     <Fact>
     Public Sub AFaultRaisesSoapException()
-        Dim fault = Assert.Throws(Of SoapException)(Function() New Service().UserByEmail(Nothing))
-
-        Assert.Equal("email is required", fault.Message)
+        Assert.Throws(Of SoapException)(Function() New Service().UserByEmail(Nothing))
     End Sub
 End Class

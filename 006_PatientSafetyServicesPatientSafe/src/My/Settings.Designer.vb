@@ -20,7 +20,7 @@ Namespace My
         <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
          Global.System.Configuration.SpecialSettingAttribute(Global.System.Configuration.SpecialSetting.WebServiceUrl), _
-         Global.System.Configuration.DefaultSettingValueAttribute("http://127.0.0.1:5080/Service.asmx")> _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://127.0.0.1:5080/PatientSafety/Service.asmx")> _
         Public ReadOnly Property PatientSafety_Services_PatientSafety_Service() As String
             Get
                 Return CType(Me("PatientSafety_Services_PatientSafety_Service"), String)

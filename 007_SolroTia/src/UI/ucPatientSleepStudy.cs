@@ -285,8 +285,8 @@ namespace SolroTia.UI
         #endregion
 
         /// <summary>
-        /// When Global.studyedffilepath is empty, a unique name built from the patient's RequestNumber is passed
-        /// to Global.A. For that reason the caller must set RequestNumber first. The return value
+        /// When Global.studyedffilepath is empty, it becomes a unique name built from the patient's
+        /// RequestNumber. For that reason the caller must set RequestNumber first. The return value
         /// is the name with the PatientConnectionResources.EXTENSION_SLEEP_TRANSACTION_DATA extension.
         /// </summary>
         public static string SaveImportedEDF(EDFFile _edf)
