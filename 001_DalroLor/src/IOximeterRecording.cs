@@ -210,39 +210,51 @@ namespace DalroLor
 
                     OximeterSignal x_signal = x.GetSignalBySignalType(signal.SignalType);
 
-                    // EndTimeCalculated follows the shortest output signal, so the gap is measured
-                    // from where that signal ends, and each signal in a recording may see a
-                    // different gap after earlier signals were appended.
-                    if (recs[i].StartTime > x.EndTimeCalculated)
-                    {
-                        // Gap samples = gap ms / (1000 / rate); e.g. a 4 s gap at 1 Hz gives 4
-                        // samples, at 75 Hz gives 300.
-                        float[] pad = new float[Math.Abs((long)Math.Round((Math.Abs((long)Math.Round((recs[i].StartTime - x.EndTimeCalculated).TotalMilliseconds)) / (1000 / signal.SampleRate)), 0))];
-
-                        if (signal.SignalType == OximeterSignalType.OximetryArtifact)
-                        {
-                            for (int m = 0; m < pad.Length; m++)
-                            {
-                                // Artifact padding is filled with 3 while every other signal type
-                                // pads with 0.
-                                pad[m] = 3;
-                            }
-                        }
-
-                        x.GetSignalBySignalType(signal.SignalType).Samples.AddRange(pad);
-                    }
-                    // Every later recording must hold each signal type the current recording
-                    // holds, or this lookup returns null and AddRange throws.
-                    x.GetSignalBySignalType(signal.SignalType).Samples.AddRange(recs[i].GetSignalBySignalType(signal.SignalType).Samples);
-
-
+                    PadUntil(x_signal, x.StartTime, recs[i].StartTime);
+                    x_signal.Samples.AddRange(signal.Samples);
                 }
                 // Set after the first recording so later recordings reuse the signals made from
                 // the first one.
                 do_not_init = true;
+                // A signal that this recording lacks is padded over the recording's length too,
+                // so that every signal spans the whole study.
+                foreach (OximeterSignal x_signal in x.Signals)
+                {
+                    if (recs[i].GetSignalBySignalType(x_signal.SignalType) == null)
+                    {
+                        PadUntil(x_signal, x.StartTime, recs[i].EndTimeCalculated);
+                    }
+                }
             }
             x.EndTime = x.EndTimeCalculated;
             return x;
+        }
+
+        /// <summary>
+        /// Pads a signal of a combined recording that begins at start from the signal's own end up
+        /// to until, if until is later.
+        /// </summary>
+        private static void PadUntil(OximeterSignal signal, DateTime start, DateTime until)
+        {
+            DateTime end = start.Add(new TimeSpan(0, 0, 0, 0, (int)Math.Round((signal.Samples.Count / ((Double)signal.SampleRate)) * 1000, 0)));
+            if (until > end)
+            {
+                // Gap samples = gap ms / (1000 / rate); e.g. a 4 s gap at 1 Hz gives 4
+                // samples, at 75 Hz gives 300.
+                float[] pad = new float[Math.Abs((long)Math.Round((Math.Abs((long)Math.Round((until - end).TotalMilliseconds)) / (1000 / signal.SampleRate)), 0))];
+
+                if (signal.SignalType == OximeterSignalType.OximetryArtifact)
+                {
+                    for (int m = 0; m < pad.Length; m++)
+                    {
+                        // Artifact padding is filled with 3 while every other signal type
+                        // pads with 0.
+                        pad[m] = 3;
+                    }
+                }
+
+                signal.Samples.AddRange(pad);
+            }
         }
 
         /// <summary>

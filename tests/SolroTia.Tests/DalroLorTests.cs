@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using DalroLor;
 using Xunit;
 
@@ -36,7 +37,7 @@ namespace SolroTiaTests {
         }
 
         [Fact]
-        public void CombineAndPadRecordingsFillsTheGapInStartOrder() {
+        public void CombineAndPadRecordingsFillsEachSignalsGapsInStartOrder() {
             var late = Recording(Night.AddSeconds(10), DateTime.MinValue,
                 Signal(OximeterSignalType.SPO2, 90, 91), Signal(OximeterSignalType.OximetryArtifact, 0, 0));
             var early = Recording(Night, DateTime.MinValue,
@@ -48,6 +49,19 @@ namespace SolroTiaTests {
             Assert.Equal(Night.AddSeconds(12), combined.EndTime);
             Assert.Equal(new float[] { 95, 96, 97, 0, 0, 0, 0, 0, 0, 0, 90, 91 }, combined.GetSignalBySignalType(OximeterSignalType.SPO2).Samples);
             Assert.Equal(new float[] { 1, 1, 1, 3, 3, 3, 3, 3, 3, 3, 0, 0 }, combined.GetSignalBySignalType(OximeterSignalType.OximetryArtifact).Samples);
+
+            // Only the first recording carries a waveform: each signal is padded from its own end.
+            Func<float, float[]> tenSeconds = value => Enumerable.Repeat(value, 10).ToArray();
+            var wave = Signal(OximeterSignalType.Pleth, Enumerable.Repeat(5f, 20).ToArray());
+            wave.SampleRate = 2;
+            var mixed = IOximeterRecording.CombineAndPadRecordings(new List<IOximeterRecording> {
+                Recording(Night, Night.AddSeconds(10), Signal(OximeterSignalType.SPO2, tenSeconds(90)), wave),
+                Recording(Night.AddSeconds(20), Night.AddSeconds(30), Signal(OximeterSignalType.SPO2, tenSeconds(80))),
+                Recording(Night.AddSeconds(40), Night.AddSeconds(50), Signal(OximeterSignalType.SPO2, tenSeconds(70))) });
+
+            Assert.Equal(tenSeconds(90).Concat(tenSeconds(0)).Concat(tenSeconds(80)).Concat(tenSeconds(0)).Concat(tenSeconds(70)), mixed.GetSignalBySignalType(OximeterSignalType.SPO2).Samples);
+            Assert.Equal(Enumerable.Repeat(5f, 20).Concat(new float[80]), mixed.GetSignalBySignalType(OximeterSignalType.Pleth).Samples);
+            Assert.Equal(Night.AddSeconds(50), mixed.EndTime);
         }
 
         [Fact]

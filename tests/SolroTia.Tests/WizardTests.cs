@@ -170,14 +170,17 @@ namespace SolroTiaTests {
                 TestProgram.Field<RadioButton>(wizard, "radioButtonShowAllRecordings").Checked = true;
                 EnterPatient(wizard, "Alma", "Allrecordings");
                 foreach (ucRecording row in TestProgram.Field<Panel>(wizard, "panelSleepStudyRecordings").Controls.OfType<ucRecording>())
-                    TestProgram.Field<CheckBox>(row, "chkImport").Checked = row.Recording.StartTime < new DateTime(2024, 3, 2, 2, 0, 0);
+                    TestProgram.Field<CheckBox>(row, "chkImport").Checked = true;
 
                 TestProgram.Answering("", () => wizard.downloadButton.PerformClick());
                 var tooLong = TestProgram.Answering("", () => Assert.False(wizard.CheckDownloadRange(new List<IOximeterRecording> {
                     Recording(Night, TimeSpan.FromHours(2)), Recording(Night.AddHours(24), TimeSpan.FromHours(1)) })));
 
                 var stored = StoredCase("Alma");
-                Assert.Equal(new[] { new DateTime(2024, 3, 1, 22, 15, 0), new DateTime(2024, 3, 2, 1, 0, 24) }, new[] { stored.Value.StartTime, stored.Value.EndTime });
+                var edf = new EDFFile();
+                edf.readFile(Path.ChangeExtension(stored.Key, PatientConnectionResources.EXTENSION_EDF));
+                Assert.Equal(new[] { new DateTime(2024, 3, 1, 22, 15, 0), new DateTime(2024, 3, 2, 6, 1, 36) }, new[] { stored.Value.StartTime, stored.Value.EndTime });
+                Assert.Equal(new[] { 1, 27996 }, new[] { edf.Header.DurationOfDataRecordInSeconds, edf.DataRecords.Count });
                 TestProgram.AssertSent(stored);
                 Assert.Single(tooLong);
             }
