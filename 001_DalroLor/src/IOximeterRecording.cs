@@ -122,9 +122,7 @@ namespace DalroLor
                             signal_to_use = signal;
                         }
                     }
-                    // Example: 300 samples at 1 Hz add 300,000 ms to the start time. The int cast
-                    // caps the span near 24.8 days.
-                    return _start_time.Add(new TimeSpan(0, 0, 0, 0, (int)Math.Round((signal_to_use.Samples.Count / ((Double)signal_to_use.SampleRate)) * 1000, 0)));
+                    return EndOf(signal_to_use, _start_time);
                 }
                 else
                 {
@@ -231,12 +229,22 @@ namespace DalroLor
         }
 
         /// <summary>
+        /// Where a signal that begins at start ends, by its sample count and rate.
+        /// </summary>
+        private static DateTime EndOf(OximeterSignal signal, DateTime start)
+        {
+            // Example: 300 samples at 1 Hz add 300,000 ms to the start time. The int cast
+            // caps the span near 24.8 days.
+            return start.Add(new TimeSpan(0, 0, 0, 0, (int)Math.Round((signal.Samples.Count / ((Double)signal.SampleRate)) * 1000, 0)));
+        }
+
+        /// <summary>
         /// Pads a signal of a combined recording that begins at start from the signal's own end up
         /// to until, if until is later.
         /// </summary>
         private static void PadUntil(OximeterSignal signal, DateTime start, DateTime until)
         {
-            DateTime end = start.Add(new TimeSpan(0, 0, 0, 0, (int)Math.Round((signal.Samples.Count / ((Double)signal.SampleRate)) * 1000, 0)));
+            DateTime end = EndOf(signal, start);
             if (until > end)
             {
                 // Gap samples = gap ms / (1000 / rate); e.g. a 4 s gap at 1 Hz gives 4
