@@ -79,7 +79,7 @@ namespace SolroTia
                     Log.AddNewLogEntry(PatientConnectionResources.SHUTINGDOWNAPPCENTER);
                 }
             }
-            else if (instances.Length == 1)
+            else if (instances.Length <= 1)
             {
                 Log.ClearLog();
                 var frmServiceCommunicationHolder = new frmServiceCommunication(false);
@@ -94,8 +94,9 @@ namespace SolroTia
             }
             else
             {
-                ShowWindowAsync(instances[0].MainWindowHandle, 2);
-                ShowWindowAsync(instances[0].MainWindowHandle, 9);
+                var running = instances.First(p => p.Id != Process.GetCurrentProcess().Id);
+                ShowWindowAsync(running.MainWindowHandle, 2);
+                ShowWindowAsync(running.MainWindowHandle, 9);
             }
 
 

@@ -100,7 +100,7 @@ namespace SolroTia
             var update1 = int.Parse(version[0]);
             var update2 = int.Parse(version[1]);
 
-            if (update1 >= 1 && update2 > 2)
+            if (update1 > 1 || (update1 == 1 && update2 > 2))
             {
                 if (!File.Exists(migrationCompletedFile))
                 {
@@ -307,7 +307,7 @@ namespace SolroTia
             string sDecrypted;
 
             TripleDESCryptoServiceProvider DES = new TripleDESCryptoServiceProvider();
-            ASCIIEncoding ae = new ASCIIEncoding();
+            UTF8Encoding ae = new UTF8Encoding();
 
             // Set the secret key for the tripleDES algorithm
             DES.Key = Convert.FromBase64String(PatientConnectionResources.TripleDESKey);
@@ -333,7 +333,7 @@ namespace SolroTia
                 inputByte = Convert.FromBase64String(sEncrypted); // convert the base-64 to a byte array
 
                 inputByte = desdecrypt.TransformFinalBlock(inputByte, 0, inputByte.GetLength(0)); // descrypt the array
-                sDecrypted = ae.GetString(inputByte);// turn the decrypted byte array into an ASCII string
+                sDecrypted = ae.GetString(inputByte);// turn the decrypted byte array into a UTF-8 string
 
             }
             catch (Exception e)
@@ -344,7 +344,7 @@ namespace SolroTia
             }
 
             DES.Clear();
-            return sDecrypted; // pass back the decrypted ASCII string
+            return sDecrypted; // pass back the decrypted string
         }
 
 
@@ -360,7 +360,7 @@ namespace SolroTia
             string sEncoded;
 
             TripleDESCryptoServiceProvider DES = new TripleDESCryptoServiceProvider();
-            ASCIIEncoding ae = new ASCIIEncoding();
+            UTF8Encoding ae = new UTF8Encoding();
 
             DES.Key = Convert.FromBase64String(PatientConnectionResources.TripleDESKey);
             DES.IV = Convert.FromBase64String(PatientConnectionResources.TripleDESIV);

@@ -29,6 +29,7 @@ namespace SolroTiaTests {
                 Patient = new Patient { NameFirst = first, NameLast = "Case", Phone = "555-" + first, BirthDate = new DateTime(1980, 1, 2), RequestNumber = first.ToLower() + "_case" },
                 Id_Organization = 1, StartTime = start, EndTime = start == DateTime.MinValue ? start : start.AddSeconds(3),
                 UploadedLastDateTime = uploaded == default(DateTime) ? DateTime.MinValue : uploaded,
+                GuidCase = uploaded == default(DateTime) ? null : Guid.NewGuid().ToString(),
                 RequiredByDateTime = requiredBy == default(DateTime) ? DateTime.MinValue : requiredBy,
                 EDFBytes = File.ReadAllBytes(edf)
             };
@@ -96,7 +97,7 @@ namespace SolroTiaTests {
             foreach (string file in Directory.GetFiles(Global.AppDataPath, "*" + PatientConnectionResources.EXTENSION_SLEEP_TRANSACTION_DATA))
                 File.Delete(file);
             Global.WriteToDisk(Global.AppDataPath + "crashed.cif", new SleepTransactionData());
-            string incomplete = StoreCase("Ina", DateTime.MinValue);
+            string incomplete = StoreCase("Inès", DateTime.MinValue);
             string stored = StoreCase("Sol", Start, requiredBy: DateTime.Now.AddDays(1));
             string sent = StoreCase("Sam", Start, uploaded: DateTime.Now, requiredBy: DateTime.Now.AddDays(10));
             File.WriteAllText(Global.AppDataPath + "unreadable" + PatientConnectionResources.EXTENSION_SLEEP_TRANSACTION_DATA, "not a case");
@@ -107,12 +108,12 @@ namespace SolroTiaTests {
 
             Assert.Equal(4, rows.Count);
             Assert.Equal(My.Resources.Resources.Ha_File, Text(rows.Single(r => r.TransactionData.Patient == null), "dataLink"));
-            Assert.Equal(new[] { "Ina Case", "555-Ina", My.Resources.Resources.EU_delete }, new[] { Text(row(incomplete), "patientName"), Text(row(incomplete), "labelFax"), Text(row(incomplete), "dataLink") });
+            Assert.Equal(new[] { "Inès Case", "555-Inès", My.Resources.Resources.EU_delete }, new[] { Text(row(incomplete), "patientName"), Text(row(incomplete), "labelFax"), Text(row(incomplete), "dataLink") });
             Assert.Equal(new[] { "Sol Case", Start.ToShortDateString(), My.Resources.Resources.MA_export_sleep_study }, new[] { Text(row(stored), "patientName"), Text(row(stored), "patientLink"), Text(row(stored), "dataLink") });
             Assert.Equal(new[] { "Sam Case", Start.ToString(My.Resources.Resources.Log_DateTime_Format), My.Resources.Resources.Web_Output }, new[] { Text(row(sent), "patientName"), Text(row(sent), "patientLink"), Text(row(sent), "dataLink") });
             Assert.Equal(Color.Pink, TestProgram.Field<Label>(row(stored), "labelFax").BackColor);
             Assert.NotEqual(Color.Pink, TestProgram.Field<Label>(row(incomplete), "labelFax").BackColor);
-            Assert.Equal(new[] { "Ina Case", "Sam Case", "Sol Case" }, Global.GetPatientNameCombo().Items.Cast<string>().OrderBy(n => n));
+            Assert.Equal(new[] { "Inès Case", "Sam Case", "Sol Case" }, Global.GetPatientNameCombo().Items.Cast<string>().OrderBy(n => n));
         }
 
         [Fact]
@@ -128,10 +129,17 @@ namespace SolroTiaTests {
             var row = Row(StoredFile("Vic"));
             Global.IsUserAuthenticated = false;
             var signedOut = TestProgram.Answering("", () => Click(row, "ExportToEDF"));
+            Global.IsUserAuthenticated = true;
+            var unknown = Row(StoreCase("Una", Start, uploaded: DateTime.Now));
+            var noReport = TestProgram.Answering("", () => {
+                Click(unknown, "ExportToEDF");
+                WaitFor(() => TestProgram.ServiceStore().Contains("CreateReport"));
+            });
 
             Assert.Equal("on disk", File.ReadAllText(report));
             Assert.Equal(2, TestProgram.OpenedFiles().Count(f => f == report));
             Assert.Single(signedOut);
+            Assert.StartsWith(My.Resources.Resources.WebException, Assert.Single(noReport));
         }
 
         static string StoredFile(string first) {
@@ -181,9 +189,13 @@ namespace SolroTiaTests {
             bool kept = File.Exists(file) && File.Exists(edf);
             var row = Row(file);
             TestProgram.Answering("", () => Click(row, "deleteSleepStudyToolStripMenuItem_Click"), "Yes");
+            string nameless = Global.AppDataPath + "nameless" + PatientConnectionResources.EXTENSION_SLEEP_TRANSACTION_DATA;
+            Global.WriteToDisk(nameless, new SleepTransactionData());
+            var namelessRow = Row(nameless);
+            TestProgram.Answering("", () => Click(namelessRow, "deleteSleepStudyToolStripMenuItem_Click"), "Yes");
 
             Assert.True(kept);
-            Assert.False(File.Exists(file) || File.Exists(edf));
+            Assert.False(File.Exists(file) || File.Exists(edf) || File.Exists(nameless));
             Assert.DoesNotContain(TestProgram.Field<Panel>(Global.Main.documentViewer1, "rowsPanel").Controls.OfType<ucSleepStudySmallIconView>(), r => r.FileName == file);
         }
 

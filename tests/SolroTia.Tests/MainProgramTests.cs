@@ -83,11 +83,13 @@ namespace SolroTiaTests {
                 wrong.ucSetup1.txtPassword.Text = "wrong";
                 wrong.ucSetup1.btnOk.PerformClick();
                 Global.WebServices.Url = "http://127.0.0.1:9/PatientSafety/Service.asmx";
+                Global.IsUserAuthenticated = true;
                 try {
                     unreachable.ucSetup1.btnOk.PerformClick();
                 } finally {
                     Global.WebServices.Url = url;
                 }
+                bool authenticatedWithoutService = Global.IsUserAuthenticated;
                 TestProgram.Configure("demo", "demo123");
                 cancelled.ucSetup1.txtLogin.Text = "someone";
                 cancelled.ucSetup1.btnCancel.PerformClick();
@@ -95,14 +97,44 @@ namespace SolroTiaTests {
                 Assert.Empty(Organizations(unlicensed).Items);
                 Assert.Equal(wrong.ucSetup1.txtUnsuccessLogin, wrong.ucSetup1.lblTestLogin.Text);
                 Assert.Equal(unreachable.ucSetup1.txtConnectionProblem, unreachable.ucSetup1.lblConnectionStatus.Text);
+                Assert.False(authenticatedWithoutService);
             }
+            // The settings also save from a control that does not sit directly on a form.
+            var inPanel = new ucSettings();
+            using (var form = new Form { Controls = { new Panel { Controls = { inPanel } } } }) {
+                form.Show();
+                inPanel.txtLogin.Text = "demo";
+                inPanel.txtPassword.Text = "wrong";
+                inPanel.btnOk.PerformClick();
+            }
+            Assert.Equal(inPanel.txtUnsuccessLogin, inPanel.lblTestLogin.Text);
             Global.AppConfig = null;
             Assert.Equal("demo", Global.InitializeConfiguration().Login);
         }
 
         [Fact]
+        public void StartingWhereNoRunningCopyIsFoundOpensTheMainWindow() {
+            TestProgram.Configure("demo", "demo123");
+            var shown = new List<string>();
+            var closer = new System.Windows.Forms.Timer { Interval = 1000 };
+            closer.Tick += (sender, e) => {
+                foreach (Form form in Application.OpenForms.Cast<Form>().ToList()) {
+                    shown.Add(form.GetType().Name);
+                    form.Close();
+                }
+            };
+            closer.Start();
+
+            typeof(ConnectionCenter).GetMethod("Main", BindingFlags.NonPublic | BindingFlags.Static).Invoke(null, new object[] { new string[0] });
+            closer.Stop();
+
+            Assert.Contains(nameof(frmMain), shown);
+        }
+
+        [Fact]
         public void TheLicenceCheckRefusesNoLicenceFileAndALicenceSignedByAnotherKey() {
             string licencePath = Global.AppDataPath + "license.key";
+            Directory.CreateDirectory(Global.AppDataPath);
             File.Delete(licencePath);
             bool withoutFile = Global.IsMedicalDeviceLicensed();
             using (var otherKey = new RSACryptoServiceProvider(2048)) {

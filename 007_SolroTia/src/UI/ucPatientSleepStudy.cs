@@ -623,11 +623,12 @@ namespace SolroTia.UI
 
                 // FileMode.Create replaces an existing export with the same name and start second.
                 // The bytes written are exactly those EDFBytes loaded.
+                byte[] edfBytes = this.EDFBytes;
                 FileStream fileStr = new FileStream(folderDlg.SelectedPath + "\\"
                                                            + patientName + "_"
                                                            + this.TransactionData.StartTime.ToString("yyyyMMddHHmmss") + ".cif",
                                                            FileMode.Create);
-                fileStr.Write(this.EDFBytes, 0, this.EDFBytes.Length);
+                fileStr.Write(edfBytes, 0, edfBytes.Length);
                 fileStr.Close();
             }
         }

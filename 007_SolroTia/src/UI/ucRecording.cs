@@ -24,7 +24,7 @@ namespace SolroTia.UI
             lblRecordingEndTime.Text = rec.EndTime.ToString(SolroTia.MDI.IDSA_LibWrapper.strings.RecordingDateFormat);
             // The duration is passed as its hours, minutes and seconds parts. For example, 22:15
             // to 06:45 the next day passes 8, 30, 0.
-            lblRecordingDuration.Text = string.Format(SolroTia.MDI.IDSA_LibWrapper.strings.RecordingDurationFormat, (rec.EndTime - rec.StartTime).Hours,(rec.EndTime-rec.StartTime).Minutes,(rec.EndTime-rec.StartTime).Seconds);
+            lblRecordingDuration.Text = string.Format(SolroTia.MDI.IDSA_LibWrapper.strings.RecordingDurationFormat, (int)(rec.EndTime - rec.StartTime).TotalHours,(rec.EndTime-rec.StartTime).Minutes,(rec.EndTime-rec.StartTime).Seconds);
             this.rec = rec;
         }
 

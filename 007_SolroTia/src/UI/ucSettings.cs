@@ -164,18 +164,18 @@ namespace SolroTia.UI
             Global.SaveAppConfiguration(Global.AppConfig);
 
             Form mainForm = this.Parent as Form;
-            // Only a successful authentication closes the dialog with OK; any other outcome
-            // reports Cancel.
-            if (Global.IsUserAuthenticated)
-            {
-                mainForm.DialogResult = DialogResult.OK;
-            }
-            else
-            {
-                mainForm.DialogResult = DialogResult.Cancel;
-            }
             if (mainForm != null)
             {
+                // Only a successful authentication closes the dialog with OK; any other outcome
+                // reports Cancel.
+                if (Global.IsUserAuthenticated)
+                {
+                    mainForm.DialogResult = DialogResult.OK;
+                }
+                else
+                {
+                    mainForm.DialogResult = DialogResult.Cancel;
+                }
                 mainForm.Close();
             }
         }
@@ -191,7 +191,7 @@ namespace SolroTia.UI
 
         /// <summary>
         /// Outside protected mode this always fails without contacting the service. Only
-        /// WebException is caught; it leaves Global.IsUserAuthenticated unchanged, and other
+        /// WebException is caught; it clears Global.IsUserAuthenticated, and other
         /// exceptions propagate to the caller.
         /// </summary>
         private bool AuthenticateUser()
@@ -221,6 +221,7 @@ namespace SolroTia.UI
                 lblTestLogin.Text = txtUnsuccessLogin;
                 lblConnectionStatus.ForeColor = System.Drawing.Color.Red;
                 lblConnectionStatus.Text = txtConnectionProblem;
+                Global.IsUserAuthenticated = false;
                 return false;
             }
         }

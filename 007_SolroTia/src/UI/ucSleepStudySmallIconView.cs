@@ -46,10 +46,10 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
         FileName = transactionFileName;
         TransactionData = transaction;
 
-        if (TransactionData != null && TransactionData.Patient == null) {
+        if (TransactionData == null || TransactionData.Patient == null) {
             patientPicture.Image = Resources.icon_crashed;
             // DateTime.MinValue means unset and is shown as an empty caption.
-            var stringText = TransactionData.UploadedLastDateTime == DateTime.MinValue ? string.Empty : TransactionData.UploadedLastDateTime.ToShortDateString();
+            var stringText = TransactionData == null || TransactionData.UploadedLastDateTime == DateTime.MinValue ? string.Empty : TransactionData.UploadedLastDateTime.ToShortDateString();
             patientLink.Text = stringText;
             patientLink.Enabled = false;
             dataLink.Text = Resources.Ha_File;
@@ -428,7 +428,7 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
                 Log.AddNewLogEntry(Resources.CreatedPdf + pdfFileName);
                 Global.OpenWithShell(pdfFileName);
             }
-            catch (WebException ex)
+            catch (Exception ex) when (ex is WebException || ex is ArgumentOutOfRangeException)
             {
                 // The shown message carries the exception text; the team message adds the login,
                 // exception and stack trace.

@@ -96,7 +96,7 @@ namespace SolroTia.Util
 	   public static bool ValidUrl(string s)
 	   {
 		  // Not anchored: a match anywhere in s passes.
-		  return new Regex(@"(http):\/\/(([-_.\w]{4,}|\d{1,3})\.{0,1})+(:\d*)?(\/[-_,\.#|!~*\w`\/]+)*(\/$)?").IsMatch(s);
+		  return new Regex(@"(https?):\/\/(([-_.\w]{4,}|\d{1,3})\.{0,1})+(:\d*)?(\/[-_,\.#|!~*\w`\/]+)*(\/$)?").IsMatch(s);
 	   }
 
 	   public static bool IsDigitsOnly( string toTest )
