@@ -197,10 +197,10 @@ namespace DalroLor
                 //Iterate through signals per recording
                 foreach (OximeterSignal signal in recs[i].Signals)
                 {
-                    // Output signals are created only from the first recording's signals; a signal
-                    // type first seen in a later recording has no output signal and fails at
-                    // GetSignalBySignalType.
-                    if (!do_not_init)
+                    // Output signals are created from the first recording's signals, and from a
+                    // signal type first seen in a later recording, which is then padded from the
+                    // study's start.
+                    if (!do_not_init || x.GetSignalBySignalType(signal.SignalType) == null)
                     {
                         x.Signals.Add(new OximeterSignal(signal.SignalType));
                         x.GetSignalBySignalType(signal.SignalType).SampleRate = signal.SampleRate;

@@ -62,6 +62,14 @@ namespace SolroTiaTests {
             Assert.Equal(tenSeconds(90).Concat(tenSeconds(0)).Concat(tenSeconds(80)).Concat(tenSeconds(0)).Concat(tenSeconds(70)), mixed.GetSignalBySignalType(OximeterSignalType.SPO2).Samples);
             Assert.Equal(Enumerable.Repeat(5f, 20).Concat(new float[80]), mixed.GetSignalBySignalType(OximeterSignalType.Pleth).Samples);
             Assert.Equal(Night.AddSeconds(50), mixed.EndTime);
+
+            // Only a later recording carries it: the waveform is padded from the study's start.
+            var later = IOximeterRecording.CombineAndPadRecordings(new List<IOximeterRecording> {
+                Recording(Night, Night.AddSeconds(10), Signal(OximeterSignalType.SPO2, tenSeconds(90))),
+                Recording(Night.AddSeconds(20), Night.AddSeconds(30), Signal(OximeterSignalType.SPO2, tenSeconds(80)), wave) });
+
+            Assert.Equal(new float[40].Concat(Enumerable.Repeat(5f, 20)), later.GetSignalBySignalType(OximeterSignalType.Pleth).Samples);
+            Assert.Equal(tenSeconds(90).Concat(tenSeconds(0)).Concat(tenSeconds(80)), later.GetSignalBySignalType(OximeterSignalType.SPO2).Samples);
         }
 
         [Fact]
