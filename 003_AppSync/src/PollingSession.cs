@@ -63,8 +63,8 @@ namespace App.Sync
         private System.Timers.Timer timeoutTimer;
                                         
         /// <summary>
-        /// Set when any reply to the current request arrives. A timeout while this is set does
-        /// nothing.
+        /// Set when any reply to the current request arrives. A header timeout while this is set
+        /// does nothing; a frame timeout retries whether or not part of the frame came.
         /// </summary>
         private bool responded;            // flag para informar se a resposta do equipamento foi recebida
 
@@ -144,7 +144,7 @@ namespace App.Sync
 
                  // se o comando for o de leitura do frame
                 case ReadState.AwaitingBody:
-                    if (sender == (object)timeoutTimer && !responded)
+                    if (sender == (object)timeoutTimer)
                     {
                         // verifica o número de tentativas
                         if (attempts < maxAttempts)

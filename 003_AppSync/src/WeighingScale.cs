@@ -181,7 +181,7 @@ namespace App.Sync
         /// On success the reported rate is applied before the session starts, so the frame requests
         /// go out at that rate.
         /// </summary>
-        private void OnConfigurationRead(object sender, ReadingEventArgs e) { if (((FaultEventArgs)e).Error() != null) { RaiseFaulted(this, new FaultEventArgs(((FaultEventArgs)e).Error())); return; } Unit(e.Mode()); BaudRate(e.BaudRate()); Mode(e.Parity()); Parity(e.Version()); Version(e.PortName()); port.BaudRate = BaudRate(); session = new PollingSession(port); session.AddFinished(new EventHandler<ResultEventArgs>(OnSessionFinished)); session.Start(); }
+        private void OnConfigurationRead(object sender, ReadingEventArgs e) { if (((FaultEventArgs)e).Error() != null) { RaiseFaulted(this, new FaultEventArgs(((FaultEventArgs)e).Error())); return; } Unit(e.Error()); BaudRate(e.BaudRate()); Mode(e.Mode()); Parity(e.Parity()); Version(e.Version()); port.BaudRate = BaudRate(); session = new PollingSession(port); session.AddFinished(new EventHandler<ResultEventArgs>(OnSessionFinished)); session.Start(); }
         /// <summary>
         /// The cast gives the exception, while e.Error() gives the downloaded batch, which is
         /// stored before the reset is sent.

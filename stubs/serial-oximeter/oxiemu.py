@@ -3,7 +3,8 @@
 and tests on this machine. Not the real device: it serves the recordings of a small text file on
 a pseudo-terminal, one request at a time, and prints the pty path as its first line on stdout.
 
-Run:     python3 oxiemu.py [--data FILE] [--log FILE] [--corrupt N] [--drop N] [--lie K] [--silent]
+Run:     python3 oxiemu.py [--data FILE] [--log FILE] [--corrupt N] [--cut N] [--drop N] [--lie K]
+         [--silent]
 Stops:   on SIGTERM or when stdin reaches EOF (keep stdin open, e.g. a pipe from the parent).
 Log:     one line per state change: date, time, erase, counter, reset, and the faults applied.
 Frames:  A5 | code | status | number (2) | L (2) | body (L) | CRC-16/CCITT-FALSE (2), big-endian.
@@ -111,6 +112,7 @@ class Oximeter:
     def __init__(self, frames, options, log):
         self.frames, self.options, self.log = frames, options, log
         self.corrupt = options.corrupt          # data frame whose next reply gets a wrong CRC
+        self.cut = options.cut                  # data frame whose next reply stops halfway
         self.counter = None                     # value of the last COUNTER, until checked
 
     def note(self, text):
@@ -133,6 +135,10 @@ class Oximeter:
             self.corrupt = None
             self.note(f"corrupt {index}")
             reply = reply[:-2] + bytes([reply[-2] ^ 0x5A, reply[-1] ^ 0xA5])
+        if index == self.cut:
+            self.cut = None
+            self.note(f"cut {index}")
+            reply = reply[:len(reply) // 2]
         return reply
 
     def answer(self, code, number, body):
@@ -171,6 +177,7 @@ def main():
     parser.add_argument("--data", default=os.path.join(here, "recordings.txt"))
     parser.add_argument("--log", help="file that gets one line per state change")
     parser.add_argument("--corrupt", type=int, metavar="N", help="first reply for frame N: bad CRC")
+    parser.add_argument("--cut", type=int, metavar="N", help="first reply for frame N: first half only")
     parser.add_argument("--drop", type=int, metavar="N", help="never answer for data frame N")
     parser.add_argument("--lie", type=int, default=0, metavar="K", help="INFO reports K more frames")
     parser.add_argument("--silent", action="store_true", help="answer STATUS only")

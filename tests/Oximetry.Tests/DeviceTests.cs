@@ -50,9 +50,11 @@ namespace OximetryTests
         {
             using (var emulator = new Emulator())
             {
-                var device = new OximeterDevice(new OximeterDriver(emulator.PortPath));
+                var driver = new OximeterDriver(emulator.PortPath);
+                var device = new OximeterDevice(driver);
 
                 Assert.Null(Download(device));
+                Assert.Equal(new[] { "SleepSat", "8N1", "1.00" }, new[] { driver.Mode(), driver.Parity(), driver.Version() });
                 var recordings = device.GetRecordings();
                 var study = new SleepStudy();
                 study.Add(recordings[1]);
@@ -146,6 +148,7 @@ namespace OximetryTests
         {
             using (var dropping = new Emulator("--drop 2"))
             using (var silent = new Emulator("--silent"))
+            using (var cut = new Emulator("--cut 1"))
             {
                 var device = new OximeterDevice(new OximeterDriver(dropping.PortPath));
 
@@ -154,6 +157,9 @@ namespace OximetryTests
                 Assert.Equal(new[] { true, true }, device.GetRecordings().Select(r => r.HasPotentialDataLoss));
                 Assert.Equal(4, dropping.Log().Count(line => line == "drop 2"));
                 Assert.NotNull(Download(new OximeterDevice(new OximeterDriver(silent.PortPath))));
+                // A frame that stops halfway is asked for again.
+                Assert.Null(Download(new OximeterDevice(new OximeterDriver(cut.PortPath))));
+                Assert.Contains("cut 1", cut.Log());
             }
         }
     }
