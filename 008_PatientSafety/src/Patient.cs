@@ -5,6 +5,7 @@ namespace PatientSafety {
     /// Patient record as sent to and read from the report service; nullable fields mean "not
     /// supplied".
     /// </summary>
+    [System.Serializable]
     public class Patient {
         public int?      IdPatient { get; set; }
         public string    NameFirst { get; set; }

@@ -7,6 +7,7 @@ namespace PatientSafety {
     /// Case record with custom serialization. EDFBytes and IDTF are not written by GetObjectData,
     /// so they are empty after a serialize round trip.
     /// </summary>
+    [System.Serializable]
     public class SleepTransactionData : ISerializable {
         private string _guidCaseField;
         private int id_organization;

@@ -5,6 +5,7 @@ namespace PatientSafety {
     /// Base account record; members are virtual so subclasses such as Physician can override them.
     /// LastLoginDate is not virtual.
     /// </summary>
+    [System.Serializable]
     public class User {
         public virtual string NPI { get; set; }
         public virtual string NameFirst { get; set; }

@@ -1,10 +1,12 @@
 using System;
 using System.Collections.Generic;
 using System.Configuration;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Net;
 using System.Text;
+using System.Threading;
 using PatientSafety.HttpClient;
 using PatientSafety.HttpClient.Models;
 using Xunit;
@@ -79,7 +81,16 @@ namespace SolroTiaTests {
             TestEdf.Write(path, ("SpO2", 100, new double[] { 96, 96, 94, 88, 0, 98 }), ("Pulse", 300, new double[] { 60, 62, 64, 0, 70, 66 }));
             var start = new DateTime(2024, 5, 6, 22, 0, 0);
 
-            var report = ReportManagerHttpClientWrapper.PostReports(User, Password, path, start, start.AddSeconds(6), 1, patient.id.Value);
+            // Sent while another reader holds the file open, under a culture with another calendar.
+            var culture = Thread.CurrentThread.CurrentCulture;
+            Thread.CurrentThread.CurrentCulture = new CultureInfo("th-TH");
+            Report report;
+            try {
+                using (new FileStream(path, FileMode.Open, FileAccess.Read, FileShare.Read))
+                    report = ReportManagerHttpClientWrapper.PostReports(User, Password, path, start, start.AddSeconds(6), 1, patient.id.Value);
+            } finally {
+                Thread.CurrentThread.CurrentCulture = culture;
+            }
             var found = ReportManagerHttpClientWrapper.Get<Report>(User, Password, "api/Reports", new Dictionary<string, object> { { "guid", report.guid } });
             Assert.Throws<WebException>(() => ReportManagerHttpClientWrapper.GetPdf(User, Password, report.id.Value));
             ReportManagerHttpClientWrapper.PostPdf(User, Password, report.id.Value);
@@ -97,9 +108,12 @@ namespace SolroTiaTests {
 
             var signedOut = Assert.Throws<WebException>(() => ReportManagerHttpClientWrapper.Get<Organization>(User, "wrong", "api/Organizations"));
             var rejected = Assert.Throws<WebException>(() => ReportManagerHttpClientWrapper.PostReports(User, Password, notEdf, DateTime.Now, DateTime.Now, 1, 1));
+            // The SOAP side answers an empty request with a fault, which is not JSON.
+            var notJson = Assert.Throws<WebException>(() => ReportManagerHttpClientWrapper.Get<Organization>(User, Password, "PatientSafety/Service.asmx"));
 
             Assert.Contains(signedOut.Message, Answer("api/Organizations", "wrong"));
             Assert.NotEqual(signedOut.Message, rejected.Message);
+            Assert.Contains("soap:Fault", notJson.Message);
         }
     }
 }

@@ -98,8 +98,8 @@ namespace PatientSafety.HttpClient {
 
             // Add parameter values
             Dictionary<string, string> parameters = new Dictionary<string, string>() {
-                { "startTime", startTime.ToString("yyyy-MM-ddTHH:mm:ss.fff") },
-                { "endTime", endTime.ToString("yyyy-MM-ddTHH:mm:ss.fff") },
+                { "startTime", startTime.ToString("yyyy-MM-ddTHH:mm:ss.fff", System.Globalization.CultureInfo.InvariantCulture) },
+                { "endTime", endTime.ToString("yyyy-MM-ddTHH:mm:ss.fff", System.Globalization.CultureInfo.InvariantCulture) },
                 { "organizationId", organizationId.ToString() },
                 { "patientId", patientId.ToString() }
             };
@@ -260,7 +260,7 @@ namespace PatientSafety.HttpClient {
 
                     // The whole file is buffered in memory before writing, so memory use grows
                     // with file size. A missing file throws IOException, which is not caught here.
-                    using (FileStream fileStream = new System.IO.FileStream(args.FileName, FileMode.Open)) {
+                    using (FileStream fileStream = new System.IO.FileStream(args.FileName, FileMode.Open, FileAccess.Read)) {
                         using (MemoryStream memStream = new System.IO.MemoryStream()) {
                             fileStream.CopyTo(memStream);
 

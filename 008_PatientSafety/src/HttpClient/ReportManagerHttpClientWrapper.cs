@@ -259,22 +259,23 @@ namespace PatientSafety.HttpClient
 
         /// <summary>
         /// Only 200 OK counts as success; 201, 204 and every other code raise WebException. The
-        /// exception message is error.message from a JSON error body.
+        /// exception message is error.message from a JSON error body, or else the body's text.
         /// </summary>
         private static void HandleError(HttpWebResponse response)
         {
             if (response.StatusCode != HttpStatusCode.OK)
             {
+                string text = GetResponseText(response);
                 try
                 {
-                    var responseObj = ParseJsonResponseObject<ErrorWrapper>(response);
-                    throw new WebException(responseObj.error.message);
+                    var responseObj = JsonConvert.DeserializeObject<ErrorWrapper>(text);
+                    throw new WebException(responseObj?.error?.message ?? text);
                 }
-                catch (Microsoft.CSharp.RuntimeBinder.RuntimeBinderException)
+                catch (JsonException)
                 {
-                    // Fallback when the error body cannot be bound: the raw body text becomes the
+                    // Fallback when the error body is not JSON: the raw body text becomes the
                     // exception message.
-                    throw new WebException(GetResponseText(response));
+                    throw new WebException(text);
                 }
             }
         }
