@@ -968,14 +968,13 @@ SkipToEnd:
     End Sub
 
     ''' <summary>
-    ''' Pumps window messages until the wall-clock second changes, which takes up to about one
-    ''' second.
+    ''' Pumps window messages until the wall-clock second has changed the given number of times.
     ''' </summary>
     Public Sub WaitSeconds(ByVal seconds As Long)
         Dim startTime As Date = Now
         Do
             ReportUtilities.RunMessageLoop()
-        Loop While DateDiff(DateInterval.Second, startTime, Now) = 0
+        Loop While DateDiff(DateInterval.Second, startTime, Now) < seconds
     End Sub
 
     ''' <summary>
@@ -1329,8 +1328,9 @@ SkipToEnd:
                     ' Character 12 is a BCD flag; characters 13 and 14 are not read.
                     recordings(recordNumber).ReservedFlag = CByte(Val(Hex(Asc(Mid(response, position * FT_EEPROM_NOT_PRESENT + FT_EEPROM_WRITE_FAILED, 1)))))
                 Else
-                    ' A record number of zero discards the whole list.
+                    ' A record number of zero discards the whole list and ends the directory.
                     recordings = Nothing
+                    Exit For
                 End If
             Next
         End If
@@ -1384,8 +1384,8 @@ SkipToEnd:
         Next
 
         For Each recording As IOximeterRecording In result
-            ' AddHandler runs each time a recording passes through here. A recording object
-            ' seen twice therefore raises each progress event twice.
+            ' The handler is removed first, so a recording seen again raises each progress event once.
+            RemoveHandler CType(recording, OximeterDownloadStatusEvent).IOximeterDownloadStatusChanged, AddressOf RecordingDownloadStatusChanged
             AddHandler CType(recording, OximeterDownloadStatusEvent).IOximeterDownloadStatusChanged, AddressOf RecordingDownloadStatusChanged
             Dim data As New SleepData()
             data.EndDate = recording.EndTime

@@ -444,9 +444,9 @@ Public Class OximeterRecordingFile
                 ' 10:00:00 followed by 10:00:04 adds three. Because the values are zero, the
                 ' status always comes out as the zero-value case.
                 If ImportData(0).Trim().Equals(String.Empty) And ImportData(1).Trim().Equals(String.Empty) And endDate <> Date.MinValue And endDate.AddSeconds(1) <> Date.Parse(ImportData(3)) Then
-                    ' The loop stops only when the previous time plus one second equals this
-                    ' line's time, so this time must be later by a whole number of seconds.
-                    While endDate.AddSeconds(1) <> Date.Parse(ImportData(3))
+                    ' The loop stops once the previous time plus one second reaches this line's
+                    ' time, so a line at or before the previous time adds none.
+                    While endDate.AddSeconds(1) < Date.Parse(ImportData(3))
                         InterpretOximeterRecordingSPO2_520(0, 0, StringTable.GetString57())
                         AddSignalValueSpO2_520(0, 0, StringTable.GetString57())
                         endDate = endDate.AddSeconds(1)

@@ -15,14 +15,14 @@ Public Class RecordingFileTests
             """03/01/24"",""22:15:00"","" 96.2"","" 72"",""N""" & vbCrLf & """03/01/24"",""22:15:01"","" 95.0"","" 74"",""X""" & vbCrLf}
         Dim seriesData As New SleepData()
         Dim events As New OximeterRecordingFile With {.RawData = "a" & vbCrLf & "b" & vbCrLf & "c" & vbCrLf & "d" & vbCrLf &
-            "96.5,72,N,2024-03-01 22:15:00" & vbCrLf & ",,,2024-03-01 22:15:03" & vbCrLf & "95,70,,2024-03-01 22:15:04" & vbCrLf}
+            "96.5,72,N,2024-03-01 22:15:00" & vbCrLf & ",,,2024-03-01 22:15:03" & vbCrLf & "95,70,,2024-03-01 22:15:04" & vbCrLf & ",,,2024-03-01 22:15:04" & vbCrLf}
         Dim eventData As New SleepData()
         Dim header As New OximeterRecordingFile With {.RawData = "Recording started: 2024-03-02 00:30:00" & vbCrLf & "a" & vbCrLf & "b" & vbCrLf &
             "00:30:00 96 70" & vbCrLf & "23:59:00 95 71" & vbCrLf & "00:01:00 94 72" & vbCrLf}
         Dim headerData As New SleepData()
 
         Assert.Equal({"96.2 72 0", "95.0 74 3"}, Numbers(series.ParseSeriesCsv(seriesData)))
-        Assert.Equal({"96.5 72 0", "0.0 0 3", "0.0 0 3", "0.0 0 3", "95.0 70 0"}, Numbers(events.ParseEventCsv(eventData)))
+        Assert.Equal({"96.5 72 0", "0.0 0 3", "0.0 0 3", "0.0 0 3", "95.0 70 0", "0.0 0 3"}, Numbers(events.ParseEventCsv(eventData)))
         Assert.Equal({"96.0 70 0", "95.0 71 0", "94.0 72 0"}, Numbers(header.ParseHeaderDate(headerData)))
         Assert.Equal({#3/1/2024 10:15:00 PM#, #3/1/2024 10:15:01 PM#, #3/1/2024 10:15:00 PM#, #3/1/2024 10:15:04 PM#, #3/2/2024 12:30:00 AM#, #3/3/2024 12:01:00 AM#},
                      {seriesData.StartDate, seriesData.EndDate, eventData.StartDate, eventData.EndDate, headerData.StartDate, headerData.EndDate})
