@@ -112,23 +112,29 @@ namespace SolroTiaTests {
             Assert.Equal("demo", Global.InitializeConfiguration().Login);
         }
 
-        [Fact]
-        public void StartingWhereNoRunningCopyIsFoundOpensTheMainWindow() {
-            TestProgram.Configure("demo", "demo123");
-            var shown = new List<string>();
-            var closer = new System.Windows.Forms.Timer { Interval = 1000 };
+        /// <summary>Runs the action, closing every open form as it comes; gives the forms closed.</summary>
+        static List<Form> ClosingEveryForm(Action action) {
+            var shown = new List<Form>();
+            var closer = new System.Windows.Forms.Timer { Interval = 200 };
             closer.Tick += (sender, e) => {
                 foreach (Form form in Application.OpenForms.Cast<Form>().ToList()) {
-                    shown.Add(form.GetType().Name);
+                    shown.Add(form);
                     form.Close();
                 }
             };
             closer.Start();
-
-            typeof(ConnectionCenter).GetMethod("Main", BindingFlags.NonPublic | BindingFlags.Static).Invoke(null, new object[] { new string[0] });
+            action();
             closer.Stop();
+            return shown;
+        }
 
-            Assert.Contains(nameof(frmMain), shown);
+        [Fact]
+        public void StartingWhereNoRunningCopyIsFoundOpensTheMainWindow() {
+            TestProgram.Configure("demo", "demo123");
+
+            var shown = ClosingEveryForm(() => typeof(ConnectionCenter).GetMethod("Main", BindingFlags.NonPublic | BindingFlags.Static).Invoke(null, new object[] { new string[0] }));
+
+            Assert.Contains(shown, form => form is frmMain);
         }
 
         [Fact]
@@ -172,19 +178,9 @@ namespace SolroTiaTests {
         public void AnUnhandledExceptionIsLoggedReportedAndShown() {
             TestProgram.Configure("demo", "demo123");
             Log.ClearLog();
-            var shown = new List<string>();
-            var closer = new System.Windows.Forms.Timer { Interval = 200 };
-            closer.Tick += (sender, e) => {
-                foreach (Form form in Application.OpenForms.Cast<Form>().ToList()) {
-                    shown.Add(form.Text);
-                    form.Close();
-                }
-            };
-            closer.Start();
 
-            typeof(ConnectionCenter).GetMethod("Application_ThreadException", BindingFlags.NonPublic | BindingFlags.Static)
-                .Invoke(null, new object[] { null, new ThreadExceptionEventArgs(new InvalidOperationException("unhandled marker")) });
-            closer.Stop();
+            var shown = ClosingEveryForm(() => typeof(ConnectionCenter).GetMethod("Application_ThreadException", BindingFlags.NonPublic | BindingFlags.Static)
+                .Invoke(null, new object[] { null, new ThreadExceptionEventArgs(new InvalidOperationException("unhandled marker")) })).Select(form => form.Text);
 
             Assert.Contains("unhandled marker", File.ReadAllText(Global.AppDataPath + PatientConnectionResources.LOG_FILENAME));
             Assert.Contains("unhandled marker", TestProgram.ServiceStore());
