@@ -21,7 +21,7 @@ for _ in $(seq 100); do
   kill -0 $service 2>/dev/null || break
   sleep 0.2
 done
-app=007_SolroTia/src/bin/Debug/net48
+app=src/SolroTia/bin/Debug/net48
 # Copies a file that differs, replacing it rather than writing into the one that a running copy
 # holds open; an unchanged one stays, so the running copy keeps its name.
 place() { cmp -s "$1" "$2" || cp --remove-destination "$1" "$2"; }

@@ -7,7 +7,7 @@
 set -u
 cd "$(dirname "$0")/.."
 export MONO_IOMAP=all LANG=C
-# The program's data folder, the logs of 002 and the desktop (where the tests export) go under
+# The program's data folder, the logs of AppOximetry and the desktop (where the tests export) go under
 # a folder of this run's own.
 export XDG_DATA_HOME=$(mktemp -d)
 export XDG_DESKTOP_DIR=$XDG_DATA_HOME/Desktop

@@ -1,8 +1,8 @@
 // Stand-in for SolroTia's report service, for runs and tests on this machine only: the real
 // service can't be had here. One Kestrel server on 127.0.0.1 answers both of the program's
-// clients: the REST API of 008's ReportManagerHttpClient and the SOAP service of 006's proxy
-// (any path ending in .asmx). Data comes from seed.json into an in-memory store written through
-// to <data>/store.json; uploaded EDFs and produced PDFs lie beside it.
+// clients: the REST API of PatientSafety's ReportManagerHttpClient and the SOAP service of
+// PatientSafetyServicesPatientSafe's proxy (any path ending in .asmx). Data comes from seed.json
+// into an in-memory store written through to <data>/store.json; uploaded EDFs and produced PDFs lie beside it.
 // Usage: dotnet run --project stubs/ReportService -- --port 5080 --data <folder> [--seed <file>]
 using ReportService;
 

@@ -1,5 +1,5 @@
 /* Stand-in for the FTDI D2XX driver, the recording oximeter behind it and the kernel32/user32
- * calls of 002_AppOximetry and SolroTia, for runs and tests on this machine (Mono on Linux). Not the real
+ * calls of AppOximetry and SolroTia, for runs and tests on this machine (Mono on Linux). Not the real
  * driver: no USB, no serial line; a single-threaded model of the device answers every write at
  * once from the recordings in a small text file.
  *
@@ -506,7 +506,7 @@ API int32_t FT_SetEventNotification(int32_t handle, int32_t mask, int32_t event)
 
 /* ---- kernel32 / user32 -------------------------------------------------------------------- */
 
-typedef struct { int64_t fields[7]; } NativeMessage;  /* passed by value, as 002 declares it */
+typedef struct { int64_t fields[7]; } NativeMessage;  /* passed by value, as AppOximetry declares it */
 
 API int32_t Sleep(int32_t ms)
 {

@@ -1,5 +1,5 @@
 #!/usr/bin/env python3
-"""Stand-in for the serial recording pulse oximeter that 003_AppSync/004_Oximetry drive, for runs
+"""Stand-in for the serial recording pulse oximeter that AppSync/Oximetry drive, for runs
 and tests on this machine. Not the real device: it serves the recordings of a small text file on
 a pseudo-terminal, one request at a time, and prints the pty path as its first line on stdout.
 

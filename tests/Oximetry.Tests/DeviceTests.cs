@@ -9,7 +9,7 @@ using Xunit;
 
 namespace OximetryTests
 {
-    /// <summary>004's OximeterDevice as the program joins it, on a driver for the emulator's port.</summary>
+    /// <summary>Oximetry's OximeterDevice as the program joins it, on a driver for the emulator's port.</summary>
     public class DeviceTests
     {
         static readonly DateTime First = new DateTime(2024, 3, 1, 22, 0, 0), Second = new DateTime(2024, 3, 2, 1, 30, 0);
