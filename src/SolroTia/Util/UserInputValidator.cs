@@ -27,11 +27,11 @@ namespace SolroTia.Util
    public static class UserInputValidator
    {
 
-	  public static bool ValidPhoneNumber(string p)
+	  public static bool ValidPhoneNumber(string phoneNumber)
 	  {
 		 // Strips formatting first: "(555) 123-4567" becomes "5551234567". Dots are not stripped,
 		 // so "555.123.4567" fails. Null input throws.
-		 string strippedPhoneNumberString = p.Replace("(", "").Replace(")", "").Replace("-", "").Replace(" ", "").Trim();
+		 string strippedPhoneNumberString = phoneNumber.Replace("(", "").Replace(")", "").Replace("-", "").Replace(" ", "").Trim();
 
 		 //	Allow blank phone number - meaning - no phone number is entered
 		 if (strippedPhoneNumberString.Length == 0) return true;
@@ -54,7 +54,7 @@ namespace SolroTia.Util
 
 			// Any exception from MailAddress counts as invalid.
 			try {
-			   string mailAddress = new MailAddress(emailAddressString).Address;
+			   new MailAddress(emailAddressString);
 			} catch {
 			   valid = false;
 			}
@@ -74,16 +74,16 @@ namespace SolroTia.Util
 		}
 
 
-	  public static bool IsWeightInKilograms(string v)
+	  public static bool IsWeightInKilograms(string weight)
 		{
 			//	Allow blank weight - meaning - no weight entered
-			if (v.Length == 0) return true;
+			if (weight.Length == 0) return true;
 
 			bool valid = true;
 			try
 			{
 				// Parsed with the current culture, with no range check, so "-3" passes.
-				float.Parse(v);
+				float.Parse(weight);
 			}
 			catch
 			{
@@ -93,10 +93,10 @@ namespace SolroTia.Util
 			return valid;
 		}
 
-	   public static bool ValidUrl(string s)
+	   public static bool ValidUrl(string url)
 	   {
-		  // Not anchored: a match anywhere in s passes.
-		  return new Regex(@"(https?):\/\/(([-_.\w]{4,}|\d{1,3})\.{0,1})+(:\d*)?(\/[-_,\.#|!~*\w`\/]+)*(\/$)?").IsMatch(s);
+		  // Not anchored: a match anywhere in url passes.
+		  return new Regex(@"(https?):\/\/(([-_.\w]{4,}|\d{1,3})\.{0,1})+(:\d*)?(\/[-_,\.#|!~*\w`\/]+)*(\/$)?").IsMatch(url);
 	   }
 
 	   public static bool IsDigitsOnly( string toTest )
