@@ -28,7 +28,7 @@ namespace SolroTia
 
         private void OnLoad(object sender, EventArgs e)
         {
-            Global.Main.e();
+            Global.Main.RefreshCaseList();
             Global.FillThePatientCombo(Global.GetPatientNameCombo());
             DetectDevice();
             deviceTimer.Start();

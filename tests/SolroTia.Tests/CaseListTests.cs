@@ -55,7 +55,7 @@ namespace SolroTiaTests {
             Global.IsUserAuthenticated = true;
             Global.Main = new ucMain();
             new Form { Controls = { Global.Main }, Size = new Size(1000, 700) }.Show();
-            Global.Main.e();
+            Global.Main.RefreshCaseList();
             return TestProgram.Field<Panel>(Global.Main.documentViewer1, "rowsPanel").Controls.OfType<ucSleepStudySmallIconView>().ToList();
         }
 

@@ -25,7 +25,7 @@ namespace SolroTia.UI
         /// <summary>
         /// Lists the stored cases again.
         /// </summary>
-        public void e()
+        public void RefreshCaseList()
         {
             documentViewer1.CreatePatientRecordControls();
         }

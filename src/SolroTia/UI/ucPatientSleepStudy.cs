@@ -20,7 +20,7 @@ namespace SolroTia.UI
     /// </summary>
     public class ucPatientSleepStudy : UserControl
     {
-        private string mp;
+        private string fileName;
         private byte[] _innerTransactionDataEDFBytes = null;
 
         /// <summary>
@@ -37,8 +37,8 @@ namespace SolroTia.UI
 
         public string FileName
         {
-            get { return this.mp; }
-            set { this.mp = value; }
+            get { return this.fileName; }
+            set { this.fileName = value; }
         }
 
         #region Variable of _innerTransactionData
@@ -95,27 +95,27 @@ namespace SolroTia.UI
         {
             add
             {
-                EventHandler @event;
-                EventHandler obj2 = this.OnPatientChanged;
+                EventHandler expected;
+                EventHandler current = this.OnPatientChanged;
                 do
                 {
-                    @event = obj2;
-                    EventHandler handler2 = (EventHandler)System.Delegate.Combine(@event, value);
-                    obj2 = Interlocked.CompareExchange<EventHandler>(ref this.OnPatientChanged, handler2, @event);
+                    expected = current;
+                    EventHandler updated = (EventHandler)System.Delegate.Combine(expected, value);
+                    current = Interlocked.CompareExchange<EventHandler>(ref this.OnPatientChanged, updated, expected);
                 }
-                while ((obj2 != @event));
+                while (current != expected);
             }
             remove
             {
-                EventHandler @event;
-                EventHandler obj2 = this.OnPatientChanged;
+                EventHandler expected;
+                EventHandler current = this.OnPatientChanged;
                 do
                 {
-                    @event = obj2;
-                    EventHandler handler2 = (EventHandler)System.Delegate.Remove(@event, value);
-                    obj2 = Interlocked.CompareExchange<EventHandler>(ref this.OnPatientChanged, handler2, @event);
+                    expected = current;
+                    EventHandler updated = (EventHandler)System.Delegate.Remove(expected, value);
+                    current = Interlocked.CompareExchange<EventHandler>(ref this.OnPatientChanged, updated, expected);
                 }
-                while ((obj2 != @event));
+                while (current != expected);
             }
         }
 
@@ -125,27 +125,27 @@ namespace SolroTia.UI
         {
             add
             {
-                ImportEventHandler importEvent;
-                ImportEventHandler obj2 = this.OnImport;
+                ImportEventHandler expected;
+                ImportEventHandler current = this.OnImport;
                 do
                 {
-                    importEvent = obj2;
-                    ImportEventHandler handler2 = (ImportEventHandler)System.Delegate.Combine(importEvent, value);
-                    obj2 = Interlocked.CompareExchange<ImportEventHandler>(ref this.OnImport, handler2, importEvent);
+                    expected = current;
+                    ImportEventHandler updated = (ImportEventHandler)System.Delegate.Combine(expected, value);
+                    current = Interlocked.CompareExchange<ImportEventHandler>(ref this.OnImport, updated, expected);
                 }
-                while ((obj2 != importEvent));
+                while (current != expected);
             }
             remove
             {
-                ImportEventHandler importEvent;
-                ImportEventHandler obj2 = this.OnImport;
+                ImportEventHandler expected;
+                ImportEventHandler current = this.OnImport;
                 do
                 {
-                    importEvent = obj2;
-                    ImportEventHandler handler2 = (ImportEventHandler)System.Delegate.Remove(importEvent, value);
-                    obj2 = Interlocked.CompareExchange<ImportEventHandler>(ref this.OnImport, handler2, importEvent);
+                    expected = current;
+                    ImportEventHandler updated = (ImportEventHandler)System.Delegate.Remove(expected, value);
+                    current = Interlocked.CompareExchange<ImportEventHandler>(ref this.OnImport, updated, expected);
                 }
-                while ((obj2 != importEvent));
+                while (current != expected);
             }
         }
 
@@ -155,27 +155,27 @@ namespace SolroTia.UI
         {
             add
             {
-                EditEventHandler objA;
-                EditEventHandler obj2 = this.OnImportUpload;
+                EditEventHandler expected;
+                EditEventHandler current = this.OnImportUpload;
                 do
                 {
-                    objA = obj2;
-                    EditEventHandler handler2 = (EditEventHandler)System.Delegate.Combine(objA, value);
-                    obj2 = Interlocked.CompareExchange<EditEventHandler>(ref this.OnImportUpload, handler2, objA);
+                    expected = current;
+                    EditEventHandler updated = (EditEventHandler)System.Delegate.Combine(expected, value);
+                    current = Interlocked.CompareExchange<EditEventHandler>(ref this.OnImportUpload, updated, expected);
                 }
-                while ((obj2 != objA));
+                while (current != expected);
             }
             remove
             {
-                EditEventHandler objA;
-                EditEventHandler obj2 = this.OnImportUpload;
+                EditEventHandler expected;
+                EditEventHandler current = this.OnImportUpload;
                 do
                 {
-                    objA = obj2;
-                    EditEventHandler handler2 = (EditEventHandler)System.Delegate.Remove(objA, value);
-                    obj2 = Interlocked.CompareExchange<EditEventHandler>(ref this.OnImportUpload, handler2, objA);
+                    expected = current;
+                    EditEventHandler updated = (EditEventHandler)System.Delegate.Remove(expected, value);
+                    current = Interlocked.CompareExchange<EditEventHandler>(ref this.OnImportUpload, updated, expected);
                 }
-                while ((obj2 != objA));
+                while (current != expected);
             }
         }
 
@@ -185,27 +185,27 @@ namespace SolroTia.UI
         {
             add
             {
-                EditPatientEventHandler editPatient;
-                EditPatientEventHandler obj2 = this.OnEditPatient;
+                EditPatientEventHandler expected;
+                EditPatientEventHandler current = this.OnEditPatient;
                 do
                 {
-                    editPatient = obj2;
-                    EditPatientEventHandler handler2 = (EditPatientEventHandler)System.Delegate.Combine(editPatient, value);
-                    obj2 = Interlocked.CompareExchange<EditPatientEventHandler>(ref this.OnEditPatient, handler2, editPatient);
+                    expected = current;
+                    EditPatientEventHandler updated = (EditPatientEventHandler)System.Delegate.Combine(expected, value);
+                    current = Interlocked.CompareExchange<EditPatientEventHandler>(ref this.OnEditPatient, updated, expected);
                 }
-                while ((obj2 != editPatient));
+                while (current != expected);
             }
             remove
             {
-                EditPatientEventHandler editPatient;
-                EditPatientEventHandler obj2 = this.OnEditPatient;
+                EditPatientEventHandler expected;
+                EditPatientEventHandler current = this.OnEditPatient;
                 do
                 {
-                    editPatient = obj2;
-                    EditPatientEventHandler handler2 = (EditPatientEventHandler)System.Delegate.Remove(editPatient, value);
-                    obj2 = Interlocked.CompareExchange<EditPatientEventHandler>(ref this.OnEditPatient, handler2, editPatient);
+                    expected = current;
+                    EditPatientEventHandler updated = (EditPatientEventHandler)System.Delegate.Remove(expected, value);
+                    current = Interlocked.CompareExchange<EditPatientEventHandler>(ref this.OnEditPatient, updated, expected);
                 }
-                while ((obj2 != editPatient));
+                while (current != expected);
             }
         }
 
@@ -478,7 +478,7 @@ namespace SolroTia.UI
             {
                 if (signal.Label.Contains("Flow"))
                 {
-                    if ((flowNum = flowNum + 1) >= 3)
+                    if (++flowNum >= 3)
                     {
                         flowExist = true;
                     }
@@ -714,12 +714,12 @@ namespace SolroTia.UI
 
         public void DeleteSleepStudy()
         {
-            string ss = "Do you want to delete a patient sleep study of " +
+            string question = "Do you want to delete a patient sleep study of " +
                         this.TransactionData.Patient?.NameLast +
                         "'s \nwith the starting time of " + this.TransactionData.StartTime.ToString("yyyy/MM/dd hh:mm:ss tt");
 
             MsgBoxResult result = Microsoft.VisualBasic.Interaction.MsgBox(
-                ss,
+                question,
                 MsgBoxStyle.YesNo,
                 "Confirm");
 
@@ -739,9 +739,9 @@ namespace SolroTia.UI
                 }
 
                 // The control must sit exactly five parents below a ucMain, or this cast throws.
-                var mM = (ucMain)Parent.Parent.Parent.Parent.Parent;
+                var main = (ucMain)Parent.Parent.Parent.Parent.Parent;
 
-                mM.e();
+                main.RefreshCaseList();
             }
         }
 
