@@ -94,20 +94,20 @@ namespace SolroTia
 
         public static void PerformMigrationIfNecessary()
         {
-            var currentUser = InitializeConfiguration();
+            var currentConfig = InitializeConfiguration();
             var migrationCompletedFile = Path.Combine(AppDataPath, "000_migration_completed");
             var version = ProductVersion().Split(new char[] { '.' });
-            var update1 = int.Parse(version[0]);
-            var update2 = int.Parse(version[1]);
+            var major = int.Parse(version[0]);
+            var minor = int.Parse(version[1]);
 
-            if (update1 > 1 || (update1 == 1 && update2 > 2))
+            if (major > 1 || (major == 1 && minor > 2))
             {
                 if (!File.Exists(migrationCompletedFile))
                 {
                     SaveAppConfiguration(new AppConfiguration
                     {
-                        Login = currentUser.Login,
-                        Password = currentUser.Password
+                        Login = currentConfig.Login,
+                        Password = currentConfig.Password
                     });
                     File.Create(migrationCompletedFile).Close();
                     BackupPatientConnectionFilesToZip();
@@ -120,8 +120,8 @@ namespace SolroTia
                 {
                     SaveAppConfiguration(new AppConfiguration
                     {
-                        Login = currentUser.Login,
-                        Password = currentUser.Password
+                        Login = currentConfig.Login,
+                        Password = currentConfig.Password
                     });
                     File.Delete(migrationCompletedFile);
                     BackupPatientConnectionFilesToZip();
@@ -169,13 +169,13 @@ namespace SolroTia
                 appDataDirInfo.Create();
             }
 
-            var configPath = GetSerializedObject(AppDataPath + PatientConnectionResources.LOCAL_CONFIG_FILENAME);
+            var configXml = GetSerializedObject(AppDataPath + PatientConnectionResources.LOCAL_CONFIG_FILENAME);
 
-            if (configPath != null)
+            if (configXml != null)
             {
 
                 var wasNull = config == null;
-                AppConfig = (AppConfiguration)DeserializeObject(configPath, typeof(AppConfiguration));
+                AppConfig = (AppConfiguration)DeserializeObject(configXml, typeof(AppConfiguration));
                 if (wasNull && AppConfig.STUDY_MAX_MINUTES_BETWEEN_RECORDINGS < 200)
                 {
                     AppConfig.STUDY_MAX_MINUTES_BETWEEN_RECORDINGS = 200;
@@ -276,23 +276,21 @@ namespace SolroTia
 
         public static void WriteToDisk(string destpath, SleepTransactionData data)
         {
-            SleepTransactionData dataForBinary = data;
-
-            if (dataForBinary.EDFBytes != null)
+            if (data.EDFBytes != null)
             {
                 // write out the edf (we will look for this later)
                 destpath = Path.ChangeExtension(destpath, PatientConnectionResources.EXTENSION_EDF);
-                File.WriteAllBytes(destpath, dataForBinary.EDFBytes);
+                File.WriteAllBytes(destpath, data.EDFBytes);
             }
 
-            byte[] dataBytes = dataForBinary.EDFBytes;
-            dataForBinary.EDFBytes = null;
+            byte[] dataBytes = data.EDFBytes;
+            data.EDFBytes = null;
 
             // write the data-only version
             destpath = Path.ChangeExtension(destpath, PatientConnectionResources.EXTENSION_SLEEP_TRANSACTION_DATA);
-            MyFinalEncrypt(destpath, SerializeObject(dataForBinary));
+            MyFinalEncrypt(destpath, SerializeObject(data));
 
-            dataForBinary.EDFBytes = dataBytes;
+            data.EDFBytes = dataBytes;
         }
 
 
@@ -307,7 +305,7 @@ namespace SolroTia
             string sDecrypted;
 
             TripleDESCryptoServiceProvider DES = new TripleDESCryptoServiceProvider();
-            UTF8Encoding ae = new UTF8Encoding();
+            UTF8Encoding utf8 = new UTF8Encoding();
 
             // Set the secret key for the tripleDES algorithm
             DES.Key = Convert.FromBase64String(PatientConnectionResources.TripleDESKey);
@@ -333,7 +331,7 @@ namespace SolroTia
                 inputByte = Convert.FromBase64String(sEncrypted); // convert the base-64 to a byte array
 
                 inputByte = desdecrypt.TransformFinalBlock(inputByte, 0, inputByte.GetLength(0)); // descrypt the array
-                sDecrypted = ae.GetString(inputByte);// turn the decrypted byte array into a UTF-8 string
+                sDecrypted = utf8.GetString(inputByte);// turn the decrypted byte array into a UTF-8 string
 
             }
             catch (Exception e)
@@ -360,7 +358,7 @@ namespace SolroTia
             string sEncoded;
 
             TripleDESCryptoServiceProvider DES = new TripleDESCryptoServiceProvider();
-            UTF8Encoding ae = new UTF8Encoding();
+            UTF8Encoding utf8 = new UTF8Encoding();
 
             DES.Key = Convert.FromBase64String(PatientConnectionResources.TripleDESKey);
             DES.IV = Convert.FromBase64String(PatientConnectionResources.TripleDESIV);
@@ -378,7 +376,7 @@ namespace SolroTia
                 FileStream fs = new FileStream(filePath, FileMode.Create);
                 StreamWriter sw = new StreamWriter(fs);
 
-                encoded = ae.GetBytes(unencryptedData); // convert to bytes
+                encoded = utf8.GetBytes(unencryptedData); // convert to bytes
                 encoded = DES.CreateEncryptor().TransformFinalBlock(encoded, 0, encoded.GetLength(0)); // encrypt
                 sEncoded = Convert.ToBase64String(encoded); // convert to base-64 string
 
@@ -480,14 +478,14 @@ namespace SolroTia
             string nameLast = Global.SleepTransactionData.Patient.NameLast.ToLower();
             DateTime birthDate = Global.SleepTransactionData.Patient.BirthDate.Value;
 
-            string first = Global.AppConfig.DefaultOrganization_ID > 0 ? Global.AppConfig.DefaultOrganization_ID.ToString() : string.Empty;
+            string organizationId = Global.AppConfig.DefaultOrganization_ID > 0 ? Global.AppConfig.DefaultOrganization_ID.ToString() : string.Empty;
 
-            if (string.IsNullOrWhiteSpace(first))
+            if (string.IsNullOrWhiteSpace(organizationId))
             {
                 return string.Empty;
             }
 
-            return nameFirst + "_" + nameLast + "_" + first + "_" + birthDate.ToString("yyyy-MM-dd");
+            return nameFirst + "_" + nameLast + "_" + organizationId + "_" + birthDate.ToString("yyyy-MM-dd");
         }
 
         public static string CreateScreeningIdentifyingString(string nameFirst, string nameLast, DateTime birthDate, string organization_ID)
