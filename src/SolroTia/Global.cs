@@ -221,7 +221,7 @@ namespace SolroTia
 
         public static void SaveAppConfiguration(AppConfiguration config)
         {
-            MyFinalEncrypt(Global.AppDataPath + PatientConnectionResources.LOCAL_CONFIG_FILENAME, SerializeObject(config));
+            EncryptToFile(Global.AppDataPath + PatientConnectionResources.LOCAL_CONFIG_FILENAME, SerializeObject(config));
         }
 
 
@@ -288,7 +288,7 @@ namespace SolroTia
 
             // write the data-only version
             destpath = Path.ChangeExtension(destpath, PatientConnectionResources.EXTENSION_SLEEP_TRANSACTION_DATA);
-            MyFinalEncrypt(destpath, SerializeObject(data));
+            EncryptToFile(destpath, SerializeObject(data));
 
             data.EDFBytes = dataBytes;
         }
@@ -296,7 +296,7 @@ namespace SolroTia
 
 
         /// <summary>
-        /// Decrypt a string that has been encrypted with MyFinalEncrypt   
+        /// Decrypt a string that has been encrypted with EncryptToFile   
         /// The IV must match that with which the data has been encrypted.
         /// </summary>
         /// <param name="filePath">The filename of the file containing a base-64 encoded string of the file data  encrypted using TripleDES </param>
@@ -350,7 +350,7 @@ namespace SolroTia
         /// Encrypt a string, write the output to a file
         /// The IV must match that with which the data be decrypted.
         /// </summary>
-        public static void MyFinalEncrypt(string filePath, string unencryptedData)
+        public static void EncryptToFile(string filePath, string unencryptedData)
         {
 
             int iExtraChars;
