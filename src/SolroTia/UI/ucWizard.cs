@@ -475,7 +475,7 @@ namespace SolroTia.UI
             this.linkImportEDF.TabIndex = 2;
             this.linkImportEDF.TabStop = true;
             this.linkImportEDF.Text = "Import EDF";
-            this.linkImportEDF.LinkClicked += new System.Windows.Forms.LinkLabelLinkClickedEventHandler(this.linkLabel1_LinkClicked);
+            this.linkImportEDF.LinkClicked += new System.Windows.Forms.LinkLabelLinkClickedEventHandler(this.linkImportEDF_LinkClicked);
             // 
             // pictureBoxDevice
             // 
@@ -544,7 +544,7 @@ namespace SolroTia.UI
             this.Controls.Add(this.flowLayoutPanel1);
             this.Name = "ucWizard";
             this.Size = new System.Drawing.Size(556, 639);
-            this.Load += new System.EventHandler(this.ucSleepWizardWithImport_Load);
+            this.Load += new System.EventHandler(this.ucWizard_Load);
             this.flowLayoutPanel1.ResumeLayout(false);
             this.flowLayoutPanel1.PerformLayout();
             this.boxPatient.ResumeLayout(false);
@@ -585,7 +585,7 @@ namespace SolroTia.UI
         /// </summary>
         /// <param name="sender">Sender of the event</param>
         /// <param name="e">Event args</param>
-        private void ucSleepWizardWithImport_Load(object sender, EventArgs e)
+        private void ucWizard_Load(object sender, EventArgs e)
         {
             panel3.Visible = false;
 
@@ -799,7 +799,7 @@ namespace SolroTia.UI
                 numberOfRecordings.Visible = true;
                 ucSleepStudyRulesForShowAllRecordings1.Visible = true;
 
-                int RecordingNotMeetingCriteria = 0;
+                int recordingsNotMeetingCriteria = 0;
 
                 foreach (IOximeterRecording recording in recordings)
                 {
@@ -818,11 +818,11 @@ namespace SolroTia.UI
                     }
                     else
                     {
-                        RecordingNotMeetingCriteria++;
+                        recordingsNotMeetingCriteria++;
                     }
 
                 }
-                numberOfRecordings.Text = (recordings.Count - RecordingNotMeetingCriteria).ToString();
+                numberOfRecordings.Text = (recordings.Count - recordingsNotMeetingCriteria).ToString();
             }
 
             panel2.Visible = false;
@@ -931,11 +931,11 @@ namespace SolroTia.UI
                 errors.SetError(txtPLname, Language.CurrentLanguage.RequiredField);
                 isValid = false;
             }
-            DateTime miniumum = new DateTime(1900, 1, 1);
+            DateTime minimum = new DateTime(1900, 1, 1);
             // Both bounds are exclusive. The picker starts at 1900-01-01, so the default value
             // always fails and a birth date must be entered. The same rule decides in
             // OnPatientTextChanged whether a patient id is issued.
-            if ((dobDateTimePicker.Value <= miniumum) || (dobDateTimePicker.Value >= DateTime.Now))
+            if ((dobDateTimePicker.Value <= minimum) || (dobDateTimePicker.Value >= DateTime.Now))
             {
                 errors.SetError(dobDateTimePicker, Language.CurrentLanguage.RequiredField); 
                 isValid = false;
@@ -953,18 +953,18 @@ namespace SolroTia.UI
         /// (min, then max, then within) and restores that box to the last stored value, so later
         /// fields are not stored.
         /// </summary>
-        private void UpdateCommentField(TextBox inputCommentField)
+        private void UpdateStudyRules(TextBox ruleTextBox)
         {
             // A pipe character is rejected before any number is parsed.
-            if (inputCommentField.Text.Contains("|"))
+            if (ruleTextBox.Text.Contains("|"))
             {
                 MessageBox.Show(Language.CurrentLanguage.CommentMessageCharecter, Language.CurrentLanguage.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Warning);
-                inputCommentField.Focus();
+                ruleTextBox.Focus();
                 return;
             }
 
             // The not-available text is left alone and not parsed.
-            if (inputCommentField.Text == Language.CurrentLanguage.NA)
+            if (ruleTextBox.Text == Language.CurrentLanguage.NA)
                 return;
 
             // Validate if entration is integer or not.
@@ -1131,9 +1131,9 @@ namespace SolroTia.UI
         private void minDurationTextBox_KeyUp(object sender, KeyEventArgs e)
         {
             // In criteria mode each key release validates, stores and reloads through
-            // UpdateCommentField. In the all-recordings view it only reloads.
+            // UpdateStudyRules. In the all-recordings view it only reloads.
             if (radioButtonSearchByCriteria.Checked)
-                UpdateCommentField(ucSleepStudyDeviceRules1.minDurationTextBox);
+                UpdateStudyRules(ucSleepStudyDeviceRules1.minDurationTextBox);
             else if (Global.CurrentOximeter != null && Global.CurrentOximeter.IsConnected)
                 LoadRecordingsMatchingCriteria(Global.CurrentOximeter);
         }
@@ -1147,7 +1147,7 @@ namespace SolroTia.UI
         private void maxDurationTextBox_KeyUp(object sender, KeyEventArgs e)
         {
             if (radioButtonSearchByCriteria.Checked)
-                UpdateCommentField(ucSleepStudyDeviceRules1.maxDurationTextBox);
+                UpdateStudyRules(ucSleepStudyDeviceRules1.maxDurationTextBox);
             else if (Global.CurrentOximeter != null && Global.CurrentOximeter.IsConnected)
                 LoadRecordingsMatchingCriteria(Global.CurrentOximeter);
 
@@ -1161,7 +1161,7 @@ namespace SolroTia.UI
         private void txtWithinMinutes_KeyUp(object sender, KeyEventArgs e)
         {
             if (radioButtonSearchByCriteria.Checked)
-                UpdateCommentField(ucSleepStudyDeviceRules1.txtWithinMinutes);
+                UpdateStudyRules(ucSleepStudyDeviceRules1.txtWithinMinutes);
             else if (Global.CurrentOximeter != null && Global.CurrentOximeter.IsConnected)
                 LoadRecordingsMatchingCriteria(Global.CurrentOximeter);
 
@@ -1171,7 +1171,7 @@ namespace SolroTia.UI
         /// </summary>
         /// <param name="sender"></param>
         /// <param name="e"></param>
-        private void linkLabel1_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
+        private void linkImportEDF_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
             if (!CheckUserAuthentication())
                 return;
@@ -1209,8 +1209,7 @@ namespace SolroTia.UI
                 string inputPatientFName = txtPFname.Text.Trim();
                 string inputPatientLName = txtPLname.Text.Trim();
                 DateTime inputPatientBirthDate= dobDateTimePicker.Value;
-                string inputPatientRequestNumber = string.Empty;
-                inputPatientRequestNumber = Global.GetPatientId();                
+                string inputPatientRequestNumber = Global.GetPatientId();
                 
                 // The study below reads StartTime, EndTime and EDFBytes from
                 // Global.SleepTransactionData after this call, not from the chosen file.
