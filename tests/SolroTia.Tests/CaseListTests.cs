@@ -122,17 +122,17 @@ namespace SolroTiaTests {
             string report = TestProgram.ReportFile(data);
             File.Delete(report);
 
-            Click(Row(StoredFile("Vic")), "ExportToEDF");
+            Click(Row(StoredFile("Vic")), "ViewReport");
             WaitFor(() => File.Exists(report) && TestProgram.OpenedFiles().Contains(report));
             File.WriteAllText(report, "on disk");
-            Click(Row(StoredFile("Vic")), "ExportToEDF");
+            Click(Row(StoredFile("Vic")), "ViewReport");
             var row = Row(StoredFile("Vic"));
             Global.IsUserAuthenticated = false;
-            var signedOut = TestProgram.Answering("", () => Click(row, "ExportToEDF"));
+            var signedOut = TestProgram.Answering("", () => Click(row, "ViewReport"));
             Global.IsUserAuthenticated = true;
             var unknown = Row(StoreCase("Una", Start, uploaded: DateTime.Now));
             var noReport = TestProgram.Answering("", () => {
-                Click(unknown, "ExportToEDF");
+                Click(unknown, "ViewReport");
                 WaitFor(() => TestProgram.ServiceStore().Contains("CreateReport"));
             });
 

@@ -49,8 +49,7 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
         if (TransactionData == null || TransactionData.Patient == null) {
             patientPicture.Image = Resources.icon_crashed;
             // DateTime.MinValue means unset and is shown as an empty caption.
-            var stringText = TransactionData == null || TransactionData.UploadedLastDateTime == DateTime.MinValue ? string.Empty : TransactionData.UploadedLastDateTime.ToShortDateString();
-            patientLink.Text = stringText;
+            patientLink.Text = TransactionData == null || TransactionData.UploadedLastDateTime == DateTime.MinValue ? string.Empty : TransactionData.UploadedLastDateTime.ToShortDateString();
             patientLink.Enabled = false;
             dataLink.Text = Resources.Ha_File;
         }
@@ -74,8 +73,7 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
                 contextMenu.Items[0].Visible = true;
                 contextMenu.Items[1].Visible = true;
                 patientPicture.Image = Resources.icon_have_transaction;
-                var stringText = TransactionData.StartTime == DateTime.MinValue ? string.Empty : TransactionData.StartTime.ToShortDateString();
-                patientLink.Text = stringText;
+                patientLink.Text = TransactionData.StartTime == DateTime.MinValue ? string.Empty : TransactionData.StartTime.ToShortDateString();
                 // Drops the handler attached in InitializeComponent, so the date caption does
                 // nothing when clicked.
                 patientLink.Click -= Link_MouseClick;
@@ -109,14 +107,13 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
 			labelFax.Text = Resources.StringZeroValue;
 		}
 
-		// A set upload time switches the caption to Web_Output, so a click goes to ExportToEDF.
+		// A set upload time switches the caption to Web_Output, so a click goes to ViewReport.
 		if (TransactionData.UploadedLastDateTime != DateTime.MinValue)
 		{
 			patientPicture.Image = Resources.icon_data_is_stored_on_server;
 			dataLink.Text = Resources.Web_Output;
 		}
-		var stringText = TransactionData.StartTime == DateTime.MinValue ? string.Empty : TransactionData.StartTime.ToString(Resources.Log_DateTime_Format);
-		patientLink.Text = stringText;
+		patientLink.Text = TransactionData.StartTime == DateTime.MinValue ? string.Empty : TransactionData.StartTime.ToString(Resources.Log_DateTime_Format);
 		patientLink.Click -= Link_MouseClick;
 		patientLink.ActiveLinkColor = Color.Black;
 		patientLink.LinkColor = Color.Black;
@@ -194,7 +191,7 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
 		}
 		if (dataLink.Text == Resources.Web_Output)
 		{
-			ExportToEDF(sender, e);
+			ViewReport(sender, e);
 		}
 		else if (dataLink.Text == Resources.MA_export_sleep_study)
 		{
@@ -209,13 +206,13 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
 			var nameFirst = Global.SleepTransactionData.Patient.NameFirst;
 			var nameLast = Global.SleepTransactionData.Patient.NameLast;
             // A missing birth date throws here, before any file is written.
-            DateTime? dateTime = new DateTime?(Global.SleepTransactionData.Patient.BirthDate.Value);
+            DateTime birthDate = Global.SleepTransactionData.Patient.BirthDate.Value;
 			// An empty request number gets a newly created PID.
 			if (pidNumber.Equals(string.Empty))
 			{
 				pidNumber = Global.GetPatientId();
 			}
-			ImportEDF(Path.ChangeExtension(Global.studyedffilepath, Resources.Bf_edf), nameFirst, nameLast, pidNumber, dateTime.Value);
+			ImportEDF(Path.ChangeExtension(Global.studyedffilepath, Resources.Bf_edf), nameFirst, nameLast, pidNumber, birthDate);
 			var fileManager = new FileManager();
 			// The name passed is the study length as a TimeSpan string, e.g. 22:00 to 05:30 gives
 			// "07:30:00".
@@ -224,27 +221,27 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
 		}
 	}
 
-	private void ExportToEDF(object sender, EventArgs e)
+	private void ViewReport(object sender, EventArgs e)
 	{
 		// Both server availability and a signed-in user are needed; with neither, only the
 		// authentication message is shown.
 		if (Global.checkLogin() && Global.IsUserAuthenticated)
 		{
-            var sleepStudyReviewForm = new SleepStudyReviewForm();
+            var request = new ReportRequest();
             string serializedObject = Global.GetSerializedObject(FileName);
-            sleepStudyReviewForm.transaction = Global.DeserializeObject(serializedObject, typeof(SleepTransactionData)) as SleepTransactionData;
+            request.transaction = Global.DeserializeObject(serializedObject, typeof(SleepTransactionData)) as SleepTransactionData;
 			// The name is built from start time, end time and case GUID, so a report already on
 			// disk is opened without contacting the server.
-			sleepStudyReviewForm.pdfFileName = Global.AppDataPath + sleepStudyReviewForm.transaction.StartTime.ToString(Resources.Ha_edf_StartTime) + sleepStudyReviewForm.transaction.EndTime.ToString(Resources.Ha_edf_EndTime) + sleepStudyReviewForm.transaction.GuidCase.ToString() + Resources.ReportPdfExtension;
-			if (new FileInfo(sleepStudyReviewForm.pdfFileName).Exists)
+			request.pdfFileName = Global.AppDataPath + request.transaction.StartTime.ToString(Resources.Ha_edf_StartTime) + request.transaction.EndTime.ToString(Resources.Ha_edf_EndTime) + request.transaction.GuidCase.ToString() + Resources.ReportPdfExtension;
+			if (new FileInfo(request.pdfFileName).Exists)
 			{
-				Global.OpenWithShell(sleepStudyReviewForm.pdfFileName);
+				Global.OpenWithShell(request.pdfFileName);
 			}
 			else
 			{
 				// The report is fetched on a separate thread so the row stays responsive during
 				// the download.
-				new Thread(sleepStudyReviewForm.CreateReport).Start();
+				new Thread(request.CreateReport).Start();
 			}
 		}
 		else
@@ -358,7 +355,7 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
 		this.patientPicture.TabIndex = 7;
 		this.patientPicture.TabStop = false;
 		this.patientPicture.MouseLeave += new System.EventHandler(this.ucPatientSleepStudy_MouseLeave);
-		this.patientPicture.Click += new System.EventHandler(this.ExportToEDF);
+		this.patientPicture.Click += new System.EventHandler(this.ViewReport);
 		this.patientPicture.MouseEnter += new System.EventHandler(this.ucPatientSleepStudyMouseOver);
 		this.contextMenu.Items.AddRange(new System.Windows.Forms.ToolStripItem[]
 		{
@@ -404,7 +401,7 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
     /// Carries the transaction and target path to the worker thread; both are set before the thread
     /// starts.
     /// </summary>
-    private sealed class SleepStudyReviewForm
+    private sealed class ReportRequest
     {
         public SleepTransactionData transaction;
 
