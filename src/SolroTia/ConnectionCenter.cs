@@ -43,14 +43,14 @@ namespace SolroTia
             Application.SetUnhandledExceptionMode(UnhandledExceptionMode.CatchException);
             AppDomain.CurrentDomain.UnhandledException += new UnhandledExceptionEventHandler(CurrentDomain_UnhandledException);
 
-            var printLocation = new DirectoryInfo(Global.AppDataPath);
+            var dataFolder = new DirectoryInfo(Global.AppDataPath);
 
 
 
 
-            if (!printLocation.Exists)
+            if (!dataFolder.Exists)
             {
-                printLocation.Create();
+                dataFolder.Create();
             }
 
 

@@ -61,12 +61,12 @@ namespace SolroTia
                         File.WriteAllBytes(LogHistoryPath, roll);
 
                         string cleanIt = File.ReadAllText(LogHistoryPath);
-                        int endAzai = cleanIt.IndexOf(appFlags);
+                        int flagIndex = cleanIt.IndexOf(appFlags);
 
 
-                        if (endAzai != -1 && cleanIt.Length > appFlags.Length)
+                        if (flagIndex != -1 && cleanIt.Length > appFlags.Length)
                         {
-                            cleanIt = cleanIt.Substring(endAzai + appFlags.Length);
+                            cleanIt = cleanIt.Substring(flagIndex + appFlags.Length);
                             cleanIt = cleanIt.TrimStart(new char[] { });
                             File.WriteAllText(LogHistoryPath, cleanIt);
                         }

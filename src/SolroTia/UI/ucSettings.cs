@@ -241,9 +241,9 @@ namespace SolroTia.UI
             }
             // Clearing and restoring txtPFname keeps its text but raises its TextChanged handlers
             // when it was not empty.
-            string temp = Global.Main.ucWizard1.txtPFname.Text;
+            string firstName = Global.Main.ucWizard1.txtPFname.Text;
             Global.Main.ucWizard1.txtPFname.Clear();
-            Global.Main.ucWizard1.txtPFname.Text = temp;
+            Global.Main.ucWizard1.txtPFname.Text = firstName;
             // lets save settings
             Global.SaveAppConfiguration(Global.AppConfig);
             // Runs on every selection change, including those raised while

@@ -29,12 +29,12 @@ namespace SolroTia.UI
         /// <summary>
         /// ctor
         /// </summary>
-        public ucWizardDownload(IOximeter m, SleepStudy study)
+        public ucWizardDownload(IOximeter oximeter, SleepStudy study)
         {
             InitializeComponent();
             this.study = study;
-            _device = m;
-            base.InitializeControl(m);
+            _device = oximeter;
+            base.InitializeControl(oximeter);
             // TotalHours keeps hours past a day. For example, 26h 5m 3s gives 26, 5, 3.
             string duration = String.Format(strings.SleepStudyDurationStringFormat, (int)study.Duration.TotalHours, study.Duration.Minutes, study.Duration.Seconds);
             // A study that crosses midnight shows both dates joined by the separator. A same-day
