@@ -200,7 +200,7 @@ namespace SolroTia
                 SetState(item, FileProgressState.Interpretting);
                 ReportManagerHttpClientWrapper.PostPdf(login, password, report.id.Value);
                 SetState(item, FileProgressState.DownloadingPDF);
-                File.WriteAllBytes(Global.AppDataPath + data.StartTime.ToString(My.Resources.Resources.Ha_edf_StartTime) + data.EndTime.ToString(My.Resources.Resources.Ha_edf_EndTime)
+                File.WriteAllBytes(Global.AppDataPath + data.StartTime.ToString(My.Resources.Resources.PdfStartTimeFormat) + data.EndTime.ToString(My.Resources.Resources.PdfEndTimeFormat)
                     + data.GuidCase + My.Resources.Resources.ReportPdfExtension, ReportManagerHttpClientWrapper.GetPdf(login, password, report.id.Value));
             }
             finally

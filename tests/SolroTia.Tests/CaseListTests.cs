@@ -107,9 +107,9 @@ namespace SolroTiaTests {
             Func<string, ucSleepStudySmallIconView> row = file => rows.Single(r => r.FileName == file);
 
             Assert.Equal(4, rows.Count);
-            Assert.Equal(My.Resources.Resources.Ha_File, Text(rows.Single(r => r.TransactionData.Patient == null), "dataLink"));
-            Assert.Equal(new[] { "Inès Case", "555-Inès", My.Resources.Resources.EU_delete }, new[] { Text(row(incomplete), "patientName"), Text(row(incomplete), "labelFax"), Text(row(incomplete), "dataLink") });
-            Assert.Equal(new[] { "Sol Case", Start.ToShortDateString(), My.Resources.Resources.MA_export_sleep_study }, new[] { Text(row(stored), "patientName"), Text(row(stored), "patientLink"), Text(row(stored), "dataLink") });
+            Assert.Equal(My.Resources.Resources.FileCaption, Text(rows.Single(r => r.TransactionData.Patient == null), "dataLink"));
+            Assert.Equal(new[] { "Inès Case", "555-Inès", My.Resources.Resources.ResumeCase }, new[] { Text(row(incomplete), "patientName"), Text(row(incomplete), "labelFax"), Text(row(incomplete), "dataLink") });
+            Assert.Equal(new[] { "Sol Case", Start.ToShortDateString(), My.Resources.Resources.ExportSleepStudy }, new[] { Text(row(stored), "patientName"), Text(row(stored), "patientLink"), Text(row(stored), "dataLink") });
             Assert.Equal(new[] { "Sam Case", Start.ToString(My.Resources.Resources.Log_DateTime_Format), My.Resources.Resources.Web_Output }, new[] { Text(row(sent), "patientName"), Text(row(sent), "patientLink"), Text(row(sent), "dataLink") });
             Assert.Equal(Color.Pink, TestProgram.Field<Label>(row(stored), "labelFax").BackColor);
             Assert.NotEqual(Color.Pink, TestProgram.Field<Label>(row(incomplete), "labelFax").BackColor);

@@ -48,8 +48,8 @@ namespace SolroTiaTests {
 
         /// <summary>Where a case's report PDF is kept.</summary>
         public static string ReportFile(PatientSafety.SleepTransactionData data) {
-            return Global.AppDataPath + data.StartTime.ToString(My.Resources.Resources.Ha_edf_StartTime)
-                + data.EndTime.ToString(My.Resources.Resources.Ha_edf_EndTime) + data.GuidCase + My.Resources.Resources.ReportPdfExtension;
+            return Global.AppDataPath + data.StartTime.ToString(My.Resources.Resources.PdfStartTimeFormat)
+                + data.EndTime.ToString(My.Resources.Resources.PdfEndTimeFormat) + data.GuidCase + My.Resources.Resources.ReportPdfExtension;
         }
 
         public static string ServiceStore() {

@@ -51,10 +51,10 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
             // DateTime.MinValue means unset and is shown as an empty caption.
             patientLink.Text = TransactionData == null || TransactionData.UploadedLastDateTime == DateTime.MinValue ? string.Empty : TransactionData.UploadedLastDateTime.ToShortDateString();
             patientLink.Enabled = false;
-            dataLink.Text = Resources.Ha_File;
+            dataLink.Text = Resources.FileCaption;
         }
         else {
-            patientName.Text = string.Format(Resources.SN_s_, TransactionData.Patient.NameFirst, TransactionData.Patient.NameLast);
+            patientName.Text = string.Format(Resources.PatientNameFormat, TransactionData.Patient.NameFirst, TransactionData.Patient.NameLast);
             labelFax.Text = TransactionData.Patient.Phone;
             if (TransactionData.StartTime == DateTime.MinValue) {
                 // Index 0 and 1 are the EDF and Compumedic items, by AddRange order; reordering
@@ -67,7 +67,7 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
                 // handler attached.
                 patientLink.Click -= Link_MouseClick;
                 patientLink.Click += Link_MouseClick;
-                dataLink.Text = Resources.EU_delete;
+                dataLink.Text = Resources.ResumeCase;
             }
             else {
                 contextMenu.Items[0].Visible = true;
@@ -80,7 +80,7 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
                 patientLink.ActiveLinkColor = Color.Black;
                 patientLink.LinkColor = Color.Black;
                 patientLink.LinkBehavior = LinkBehavior.NeverUnderline;
-                dataLink.Text = Resources.MA_export_sleep_study;
+                dataLink.Text = Resources.ExportSleepStudy;
             }
 
             // Pink from three days before the due time onward. Due on the 10th at 09:00, it turns
@@ -98,7 +98,7 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
 
 		if (TransactionData != null && TransactionData.Patient != null)
 		{
-			patientName.Text = string.Format(Resources.SN_s_, TransactionData.Patient.NameFirst, TransactionData.Patient.NameLast);
+			patientName.Text = string.Format(Resources.PatientNameFormat, TransactionData.Patient.NameFirst, TransactionData.Patient.NameLast);
 			labelFax.Text = TransactionData.Patient.Phone;
 		}
 		else
@@ -170,7 +170,7 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
 		// The caption doubles as the action selector: OpenSleepStudy sets it from the same resource
 		// strings compared here, so editing one of those strings changes both the label and which
 		// branch runs.
-		if (dataLink.Text == Resources.EU_delete)
+		if (dataLink.Text == Resources.ResumeCase)
 		{
 			try
 			{
@@ -182,8 +182,8 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
 			catch (Exception ex)
 			{
 				Log.EnterLogBlock();
-				Log.AddNewLogEntry(Resources.EG_Exception_ + ex.Message);
-				Log.AddNewLogEntry(Resources.ES_Stack_Trace_ + Environment.NewLine + Environment.NewLine + ex.StackTrace);
+				Log.AddNewLogEntry(Resources.ExceptionLabel + ex.Message);
+				Log.AddNewLogEntry(Resources.StackTraceLabel + Environment.NewLine + Environment.NewLine + ex.StackTrace);
 				Log.EnterLogBlock();
 			}
 			// Runs whether or not the try block failed, so the list is rebuilt either way.
@@ -193,11 +193,11 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
 		{
 			ViewReport(sender, e);
 		}
-		else if (dataLink.Text == Resources.MA_export_sleep_study)
+		else if (dataLink.Text == Resources.ExportSleepStudy)
 		{
             string serializedObject = Global.GetSerializedObject(FileName);
 			Global.SleepTransactionData = Global.DeserializeObject(serializedObject, typeof(SleepTransactionData)) as SleepTransactionData;
-			Log.AddNewLogEntry(Resources.CT_open_a_new_case + Global.SleepTransactionData.Patient.NameFirst + Resources.AB_space + Global.SleepTransactionData.Patient.NameLast);
+			Log.AddNewLogEntry(Resources.OpenCase + Global.SleepTransactionData.Patient.NameFirst + Resources.Space + Global.SleepTransactionData.Patient.NameLast);
 			// The settings file is made active before the organization ID is set on
 			// Global.SleepTransactionData.
 			Global.studyedffilepath = FileName;
@@ -212,7 +212,7 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
 			{
 				pidNumber = Global.GetPatientId();
 			}
-			ImportEDF(Path.ChangeExtension(Global.studyedffilepath, Resources.Bf_edf), nameFirst, nameLast, pidNumber, birthDate);
+			ImportEDF(Path.ChangeExtension(Global.studyedffilepath, Resources.EdfExtension), nameFirst, nameLast, pidNumber, birthDate);
 			var fileManager = new FileManager();
 			// The name passed is the study length as a TimeSpan string, e.g. 22:00 to 05:30 gives
 			// "07:30:00".
@@ -232,7 +232,7 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
             request.transaction = Global.DeserializeObject(serializedObject, typeof(SleepTransactionData)) as SleepTransactionData;
 			// The name is built from start time, end time and case GUID, so a report already on
 			// disk is opened without contacting the server.
-			request.pdfFileName = Global.AppDataPath + request.transaction.StartTime.ToString(Resources.Ha_edf_StartTime) + request.transaction.EndTime.ToString(Resources.Ha_edf_EndTime) + request.transaction.GuidCase.ToString() + Resources.ReportPdfExtension;
+			request.pdfFileName = Global.AppDataPath + request.transaction.StartTime.ToString(Resources.PdfStartTimeFormat) + request.transaction.EndTime.ToString(Resources.PdfEndTimeFormat) + request.transaction.GuidCase.ToString() + Resources.ReportPdfExtension;
 			if (new FileInfo(request.pdfFileName).Exists)
 			{
 				Global.OpenWithShell(request.pdfFileName);
@@ -248,7 +248,7 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
 		{
 			if (!Global.IsUserAuthenticated)
 			{
-				MessageBox.Show(Resources.EV_is_not_authenticated);
+				MessageBox.Show(Resources.NotAuthenticated);
 				return;
 			}
 			MessageBox.Show(Resources.Configuration_Settings_Incorrect);
@@ -432,8 +432,8 @@ public class ucSleepStudySmallIconView : ucPatientSleepStudy
                 MessageBox.Show(ex.Message, Resources.WebException, MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
                 var text = Resources.StringZeroValue;
                 text = text + Resources.UserPasswordWithValue + Global.AppConfig.Login + Resources.Symbol126;
-                text = text + Resources.EG_Exception_ + ex.Message + Resources.Symbol126;
-                text = text + Resources.ES_Stack_Trace_ + Environment.NewLine + Environment.NewLine + ex.StackTrace;
+                text = text + Resources.ExceptionLabel + ex.Message + Resources.Symbol126;
+                text = text + Resources.StackTraceLabel + Environment.NewLine + Environment.NewLine + ex.StackTrace;
                 ConnectionCenter.ReportError(text);
             }
         }

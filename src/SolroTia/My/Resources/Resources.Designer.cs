@@ -114,21 +114,21 @@ namespace My.Resources
             }
         }
 
-        internal static string AB_space {
+        internal static string Space {
             get {
-                return ResourceManager.GetString("AB_space", resourceCulture);
+                return ResourceManager.GetString("Space", resourceCulture);
             }
         }
 
-        internal static string Bf_edf {
+        internal static string EdfExtension {
             get {
-                return ResourceManager.GetString("Bf_edf", resourceCulture);
+                return ResourceManager.GetString("EdfExtension", resourceCulture);
             }
         }
 
-        internal static string CT_open_a_new_case {
+        internal static string OpenCase {
             get {
-                return ResourceManager.GetString("CT_open_a_new_case", resourceCulture);
+                return ResourceManager.GetString("OpenCase", resourceCulture);
             }
         }
 
@@ -144,45 +144,45 @@ namespace My.Resources
             }
         }
 
-        internal static string EG_Exception_ {
+        internal static string ExceptionLabel {
             get {
-                return ResourceManager.GetString("EG_Exception_", resourceCulture);
+                return ResourceManager.GetString("ExceptionLabel", resourceCulture);
             }
         }
 
-        internal static string ES_Stack_Trace_ {
+        internal static string StackTraceLabel {
             get {
-                return ResourceManager.GetString("ES_Stack_Trace_", resourceCulture);
+                return ResourceManager.GetString("StackTraceLabel", resourceCulture);
             }
         }
 
-        internal static string EU_delete {
+        internal static string ResumeCase {
             get {
-                return ResourceManager.GetString("EU_delete", resourceCulture);
+                return ResourceManager.GetString("ResumeCase", resourceCulture);
             }
         }
 
-        internal static string EV_is_not_authenticated {
+        internal static string NotAuthenticated {
             get {
-                return ResourceManager.GetString("EV_is_not_authenticated", resourceCulture);
+                return ResourceManager.GetString("NotAuthenticated", resourceCulture);
             }
         }
 
-        internal static string Ha_File {
+        internal static string FileCaption {
             get {
-                return ResourceManager.GetString("Ha_File", resourceCulture);
+                return ResourceManager.GetString("FileCaption", resourceCulture);
             }
         }
 
-        internal static string Ha_edf_EndTime {
+        internal static string PdfEndTimeFormat {
             get {
-                return ResourceManager.GetString("Ha_edf_EndTime", resourceCulture);
+                return ResourceManager.GetString("PdfEndTimeFormat", resourceCulture);
             }
         }
 
-        internal static string Ha_edf_StartTime {
+        internal static string PdfStartTimeFormat {
             get {
-                return ResourceManager.GetString("Ha_edf_StartTime", resourceCulture);
+                return ResourceManager.GetString("PdfStartTimeFormat", resourceCulture);
             }
         }
 
@@ -192,9 +192,9 @@ namespace My.Resources
             }
         }
 
-        internal static string MA_export_sleep_study {
+        internal static string ExportSleepStudy {
             get {
-                return ResourceManager.GetString("MA_export_sleep_study", resourceCulture);
+                return ResourceManager.GetString("ExportSleepStudy", resourceCulture);
             }
         }
 
@@ -210,9 +210,9 @@ namespace My.Resources
             }
         }
 
-        internal static string SN_s_ {
+        internal static string PatientNameFormat {
             get {
-                return ResourceManager.GetString("SN_s_", resourceCulture);
+                return ResourceManager.GetString("PatientNameFormat", resourceCulture);
             }
         }
 
