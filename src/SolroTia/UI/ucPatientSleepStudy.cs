@@ -357,8 +357,8 @@ namespace SolroTia.UI
                 }		
                 // Every signal gets the full short range, -32768 to 32767, whatever the source
                 // file declared.
-                signal.DigitalMinimum = -32768;
-                signal.DigitalMaximum = 32767;
+                signal.DigitalMinimum = short.MinValue;
+                signal.DigitalMaximum = short.MaxValue;
                 #endregion	
             }
 
