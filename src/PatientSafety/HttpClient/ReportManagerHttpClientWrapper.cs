@@ -154,19 +154,19 @@ namespace PatientSafety.HttpClient
         /// </summary>
         public static List<Physician> GetPhysicians(string username, string password)
         {
-            var physicians = Get<Shared>(username, password, StringTable.GetString58());
+            var sharedReports = Get<Shared>(username, password, StringTable.GetString58());
 
             var userIds = new List<int>();
-            foreach (var physician in physicians)
+            foreach (var sharedReport in sharedReports)
             {
                 // A link with a null userId throws InvalidOperationException here.
-                userIds.Add((int)physician.userId);
+                userIds.Add((int)sharedReport.userId);
             }
             // With no links the joined list is an empty string, and the user query is still sent.
             var userIdsStr = string.Join(StringTable.GetString59(), userIds);
 
-            var queryString = new Dictionary<string, object> {{ StringTable.GetString60(), StringTable.GetString61() + userIdsStr + StringTable.GetString62() }};
-            var users = Get<Models.User>(username, password, StringTable.GetString63(), queryString);
+            var queryStringParams = new Dictionary<string, object> {{ StringTable.GetString60(), StringTable.GetString61() + userIdsStr + StringTable.GetString62() }};
+            var users = Get<Models.User>(username, password, StringTable.GetString63(), queryStringParams);
             var result = new List<Physician>();
             foreach (var user in users)
             {
