@@ -286,9 +286,9 @@ namespace PatientSafety.HttpClient
         /// </summary>
         private static bool HasMoreRows<T>(ResponseList<T> responseObject)
         {
-            var index = responseObject.offset + responseObject.limit;
+            var nextOffset = responseObject.offset + responseObject.limit;
             var count = responseObject.count;
-            if (index < count)
+            if (nextOffset < count)
             {
                 return true;
             }
