@@ -1,5 +1,4 @@
 using System;
-using PatientSafety.HttpClient.Models;
 
 namespace PatientSafety.HttpClient.Models
 {
