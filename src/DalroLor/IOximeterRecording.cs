@@ -188,9 +188,9 @@ namespace DalroLor
             // Sorts the caller's list in place by StartTime through CompareTo, so the caller's
             // order changes. An empty list throws at recs[0].
             recs.Sort();
-            IOximeterRecording x = new TestOximeterRecording();
+            IOximeterRecording combined = new TestOximeterRecording();
             Boolean do_not_init = false;
-            x.StartTime = recs[0].StartTime;
+            combined.StartTime = recs[0].StartTime;
             //Iterate through each recording
             for (int i = 0; i < recs.Count; i++)
             {
@@ -200,32 +200,32 @@ namespace DalroLor
                     // Output signals are created from the first recording's signals, and from a
                     // signal type first seen in a later recording, which is then padded from the
                     // study's start.
-                    if (!do_not_init || x.GetSignalBySignalType(signal.SignalType) == null)
+                    if (!do_not_init || combined.GetSignalBySignalType(signal.SignalType) == null)
                     {
-                        x.Signals.Add(new OximeterSignal(signal.SignalType));
-                        x.GetSignalBySignalType(signal.SignalType).SampleRate = signal.SampleRate;
+                        combined.Signals.Add(new OximeterSignal(signal.SignalType));
+                        combined.GetSignalBySignalType(signal.SignalType).SampleRate = signal.SampleRate;
                     }
 
-                    OximeterSignal x_signal = x.GetSignalBySignalType(signal.SignalType);
+                    OximeterSignal combined_signal = combined.GetSignalBySignalType(signal.SignalType);
 
-                    PadUntil(x_signal, x.StartTime, recs[i].StartTime);
-                    x_signal.Samples.AddRange(signal.Samples);
+                    PadUntil(combined_signal, combined.StartTime, recs[i].StartTime);
+                    combined_signal.Samples.AddRange(signal.Samples);
                 }
                 // Set after the first recording so later recordings reuse the signals made from
                 // the first one.
                 do_not_init = true;
                 // A signal that this recording lacks is padded over the recording's length too,
                 // so that every signal spans the whole study.
-                foreach (OximeterSignal x_signal in x.Signals)
+                foreach (OximeterSignal combined_signal in combined.Signals)
                 {
-                    if (recs[i].GetSignalBySignalType(x_signal.SignalType) == null)
+                    if (recs[i].GetSignalBySignalType(combined_signal.SignalType) == null)
                     {
-                        PadUntil(x_signal, x.StartTime, recs[i].EndTimeCalculated);
+                        PadUntil(combined_signal, combined.StartTime, recs[i].EndTimeCalculated);
                     }
                 }
             }
-            x.EndTime = x.EndTimeCalculated;
-            return x;
+            combined.EndTime = combined.EndTimeCalculated;
+            return combined;
         }
 
         /// <summary>

@@ -67,14 +67,14 @@ namespace DalroLor
         {
             get 
             {
-                TimeSpan x = new TimeSpan();
+                TimeSpan total = new TimeSpan();
                 foreach(IOximeterRecording recording in recordings)
                 {
                     // Adds only each recording's own span, so the time between recordings is left
                     // out; overlapping recordings are counted twice.
-                    x = x + (recording.EndTime - recording.StartTime);
+                    total = total + (recording.EndTime - recording.StartTime);
                 }
-                return x;
+                return total;
             }
         }
 

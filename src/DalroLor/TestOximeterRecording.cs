@@ -87,9 +87,9 @@ namespace DalroLor
         {
             // Reads a CSV beside the application base directory; a missing file throws before any
             // progress event is raised, and the sleep_data argument is not used.
-            String x = File.ReadAllText(AppDomain.CurrentDomain.BaseDirectory + "SolroTia_CSV_Sample.csv");
+            String csv = File.ReadAllText(AppDomain.CurrentDomain.BaseDirectory + "SolroTia_CSV_Sample.csv");
             RaiseRecordingDownloadStatusChanged();
-            return x;
+            return csv;
         }
 
     }
