@@ -235,7 +235,7 @@ namespace DalroLor
         {
             // Example: 300 samples at 1 Hz add 300,000 ms to the start time. The int cast
             // caps the span near 24.8 days.
-            return start.Add(new TimeSpan(0, 0, 0, 0, (int)Math.Round((signal.Samples.Count / ((Double)signal.SampleRate)) * 1000, 0)));
+            return start.Add(new TimeSpan(0, 0, 0, 0, (int)Math.Round((signal.Samples.Count / signal.SampleRate) * 1000, 0)));
         }
 
         /// <summary>

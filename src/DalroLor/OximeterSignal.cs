@@ -93,10 +93,9 @@ namespace DalroLor
         /// <returns></returns>
         public EDFSignal GetEDFSignal(float digital_max, float digital_min, float physical_max, float physical_min)
         {
-            EDFSignal val;
             // Label and LabelType both take the enum member name, and Key is a new Guid on every
             // call, so two calls for the same signal never give equal keys.
-            val = new EDFSignal()
+            return new EDFSignal()
             {
                 DigitalMaximum = digital_max,
                 DigitalMinimum = digital_min,
@@ -107,7 +106,6 @@ namespace DalroLor
                 NumberOfSamplesPerDataRecord = int.Parse(Math.Round(this.SampleRate, 0).ToString()),
                 Key = Guid.NewGuid()
             };
-            return val;
         }
 
         /// <summary>
