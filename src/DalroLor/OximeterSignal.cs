@@ -145,7 +145,7 @@ namespace DalroLor
                 else if (this.SignalType == OximeterSignalType.Pleth)
                 {
                     // Pleth takes the full signed 16-bit range, 32767 down to -32768.
-                    return 32767;
+                    return short.MaxValue;
                 }
                 else
                 {
@@ -175,7 +175,7 @@ namespace DalroLor
                 }
                 else if (this.SignalType == OximeterSignalType.Pleth)
                 {
-                    return -32768;
+                    return short.MinValue;
                 }
                 else
                 {
