@@ -14,7 +14,7 @@ namespace SolroTia.EDF
     /// </summary>
     public class EDFFile
     {
-        private int signalsGiven;
+        private int signalsAdded;
 
         public EDFHeader Header { get; } = new EDFHeader();
         public List<EDFDataRecord> DataRecords { get; } = new List<EDFDataRecord>();
@@ -69,7 +69,7 @@ namespace SolroTia.EDF
         /// </summary>
         public void addSignal(EDFSignal signal, IList<float> samples)
         {
-            give(signal);
+            addToHeader(signal);
             int perRecord = signal.NumberOfSamplesPerDataRecord;
             int records = (samples.Count + perRecord - 1) / perRecord;
             while (DataRecords.Count < records)
@@ -181,7 +181,7 @@ namespace SolroTia.EDF
             signals.ForEach(s => s.Prefiltering = text(80));
             signals.ForEach(s => s.NumberOfSamplesPerDataRecord = int.Parse(text(8), CultureInfo.InvariantCulture));
             signals.ForEach(s => text(32));
-            signals.ForEach(give);
+            signals.ForEach(addToHeader);
 
             // A count of -1 (unknown) reads to the end; a record cut short is left out.
             int recordBytes = signals.Sum(s => s.NumberOfSamplesPerDataRecord) * 2;
@@ -209,9 +209,9 @@ namespace SolroTia.EDF
             }
         }
 
-        private void give(EDFSignal signal)
+        private void addToHeader(EDFSignal signal)
         {
-            signal.IndexNumberWithLabel = signalsGiven++ + ":" + signal.Label;
+            signal.IndexNumberWithLabel = signalsAdded++ + ":" + signal.Label;
             Header.Signals.Add(signal);
         }
 
