@@ -288,7 +288,7 @@ Public Class OximeterDevice
     End Function
 
     Private Function OpenBySerialNumber(ByVal serialNumber As String) As Boolean
-        ftStatus = FT_OpenEx(serialNumber, 1, ftHandle)
+        ftStatus = FT_OpenEx(serialNumber, FT_OPEN_BY_SERIAL_NUMBER, ftHandle)
         Dim result As Boolean
         If ftStatus = FT_OK Then
             result = True
@@ -297,7 +297,7 @@ Public Class OximeterDevice
     End Function
 
     Private Function OpenByDescription(ByVal deviceDescription As String) As Boolean
-        ftStatus = FT_OpenEx(deviceDescription, 2, ftHandle)
+        ftStatus = FT_OpenEx(deviceDescription, FT_OPEN_BY_DESCRIPTION, ftHandle)
         Dim result As Boolean
         If ftStatus = FT_OK Then
             result = True
@@ -340,7 +340,7 @@ Public Class OximeterDevice
     End Function
 
     Private Function PurgeReceive() As Boolean
-        ftStatus = FT_Purge(ftHandle, 1)
+        ftStatus = FT_Purge(ftHandle, FT_PURGE_RX)
         Dim result As Boolean
         If ftStatus = FT_OK Then
             result = True
@@ -349,7 +349,7 @@ Public Class OximeterDevice
     End Function
 
     Private Function PurgeTransmit() As Boolean
-        ftStatus = FT_Purge(ftHandle, 2)
+        ftStatus = FT_Purge(ftHandle, FT_PURGE_TX)
         Dim result As Boolean
         If ftStatus = FT_OK Then
             result = True
@@ -804,7 +804,7 @@ Public Class OximeterDevice
                 ' wait ends on the next received character or after one second.
                 eventHandle = CreateEvent(IntPtr.Zero, 0, -1, StringTable.GetString1()).ToInt64()
                 packet = StringTable.GetString1()
-                Dim eventMask As Long = 1
+                Dim eventMask As Long = FT_EVENT_RXCHAR
                 ' Mask 1 is FT_EVENT_RXCHAR, so the driver signals the event whenever a
                 ' character arrives.
                 FT_SetEventNotification(ftHandle, CInt(eventMask), CInt(eventHandle))
@@ -1002,7 +1002,7 @@ SkipToEnd:
         data = StringTable.GetString1()
         eventHandle = CreateEvent(IntPtr.Zero, 0, -1, StringTable.GetString1()).ToInt64()
         packet = StringTable.GetString1()
-        Dim eventMask As Long = 1
+        Dim eventMask As Long = FT_EVENT_RXCHAR
         FT_SetEventNotification(ftHandle, CInt(eventMask), CInt(eventHandle))
 
         Do
@@ -1696,9 +1696,9 @@ SkipToEnd:
     Private Sub ApplyDefaultSettings()
         'Minolta 300I settings
         baudRate = FT_BAUD_115200
-        wordLength = 8
-        stopBits = 0
-        parity = 0
+        wordLength = FT_BITS_8
+        stopBits = FT_STOP_BITS_1
+        parity = FT_PARITY_NONE
         flowControl = FT_FLOW_RTS_CTS
     End Sub
 
