@@ -136,9 +136,9 @@ Public Class OximeterRecordingFile
 
     Public Overrides Function InterpretOximeterRecordingRawData(sleepDataUPE As PatientSafety.SleepData) As String
         Me.sleepDataUPE = sleepDataUPE
-        Dim pulse As Integer = 0
+        Dim statusByte As Integer = 0
         Dim SpO2 As Double
-        Dim LOX As Integer = 0
+        Dim pulseRate As Integer = 0
         Dim byteCount As Long
         Dim errorCount As Integer = 0
         Dim lastByteNumber As Integer = 0
@@ -162,7 +162,7 @@ Public Class OximeterRecordingFile
 
         Dim numberOfStatesInCurrentSegment As Integer = 0
         ' Each record is four characters. The first two are SpO2 in tenths as a big-endian
-        ' 16-bit value, the third is read into LOX and the fourth into pulse. RawData's length
+        ' 16-bit value, the third is read into pulseRate and the fourth into statusByte. RawData's length
         ' must be a multiple of four; otherwise Mid returns an empty string for the last
         ' record and Asc throws.
         For byteCount = 1 To RawData.Length Step 4
@@ -175,19 +175,19 @@ Public Class OximeterRecordingFile
             ' stored as 96.2.
             Dim SpO2value As Integer = (Asc(Mid(RawData, byteCount, 1)) * 256) + Asc(Mid(RawData, byteCount + 1, 1))
 
-            LOX = Asc(Mid(RawData, byteCount + 2, 1))
-            pulse = Asc(Mid(RawData, byteCount + 3, 1))
+            pulseRate = Asc(Mid(RawData, byteCount + 2, 1))
+            statusByte = Asc(Mid(RawData, byteCount + 3, 1))
             SpO2 = SpO2value / 10
-            humanReadableData = humanReadableData & CStr(SpO2) & StringTable.GetString35() & CStr(LOX) & IIf(pulse = 0, String.Empty, StringTable.GetString35() & Chr(pulse)) & StringTable.GetString36()
+            humanReadableData = humanReadableData & CStr(SpO2) & StringTable.GetString35() & CStr(pulseRate) & IIf(statusByte = 0, String.Empty, StringTable.GetString35() & Chr(statusByte)) & StringTable.GetString36()
 
             numberOfStatesInCurrentSegment = numberOfStatesInCurrentSegment + 1
 
-            ' LOX carries the third byte and is passed as the pulse value to both the status
+            ' pulseRate carries the third byte and is passed as the pulse value to both the status
             ' code and the Pulse signal. The fourth byte becomes a one-character status,
             ' and a zero byte maps to an empty status.
-            GetSignalBySignalType(OximeterSignalType.OximetryArtifact).Samples.Add(InterpretOximeterRecordingStatusCodeInteger(SpO2, LOX, IIf(pulse = 0, String.Empty, Chr(pulse))))
+            GetSignalBySignalType(OximeterSignalType.OximetryArtifact).Samples.Add(InterpretOximeterRecordingStatusCodeInteger(SpO2, pulseRate, IIf(statusByte = 0, String.Empty, Chr(statusByte))))
             GetSignalBySignalType(OximeterSignalType.SpO2).Samples.Add(SpO2)
-            GetSignalBySignalType(OximeterSignalType.Pulse).Samples.Add(LOX)
+            GetSignalBySignalType(OximeterSignalType.Pulse).Samples.Add(pulseRate)
 
 
             ' At 60, every 15 records become 16: the 9th sample of the segment is duplicated
@@ -219,8 +219,8 @@ Public Class OximeterRecordingFile
             End If
 
 
-            InterpretOximeterRecordingSPO2_520(SpO2, LOX, IIf(pulse = 0, String.Empty, Chr(pulse)))
-            AddSignalValueSpO2_520(SpO2, LOX, IIf(pulse = 0, String.Empty, Chr(pulse)))
+            InterpretOximeterRecordingSPO2_520(SpO2, pulseRate, IIf(statusByte = 0, String.Empty, Chr(statusByte)))
+            AddSignalValueSpO2_520(SpO2, pulseRate, IIf(statusByte = 0, String.Empty, Chr(statusByte)))
 
             ' With the extra +1 and -1 above, errorCount always equals the number of samples
             ' in each of the three signals.
