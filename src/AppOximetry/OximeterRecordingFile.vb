@@ -140,8 +140,8 @@ Public Class OximeterRecordingFile
         Dim SpO2 As Double
         Dim pulseRate As Integer = 0
         Dim byteCount As Long
-        Dim errorCount As Integer = 0
-        Dim lastByteNumber As Integer = 0
+        Dim signalSampleCount As Integer = 0
+        Dim plethSampleCount As Integer = 0
         Dim SamplingRate As Double = 0
         Dim PulseSamplingRate As Double = 0
         Dim humanReadableData As String = StringTable.GetString1()
@@ -201,7 +201,7 @@ Public Class OximeterRecordingFile
                 GetSignalBySignalType(OximeterSignalType.Pulse).Samples.Insert(TempIndex, GetSignalBySignalType(OximeterSignalType.Pulse).Samples(TempIndex))
                 GetSignalBySignalType(OximeterSignalType.OximetryArtifact).Samples.Insert(TempIndex, GetSignalBySignalType(OximeterSignalType.OximetryArtifact).Samples(TempIndex))
 
-                errorCount = errorCount + 1
+                signalSampleCount = signalSampleCount + 1
                 numberOfStatesInCurrentSegment = 0
             End If
 
@@ -214,7 +214,7 @@ Public Class OximeterRecordingFile
                 GetSignalBySignalType(OximeterSignalType.Pulse).Samples.RemoveAt(GetSignalBySignalType(OximeterSignalType.Pulse).Samples.Count - 12)
                 GetSignalBySignalType(OximeterSignalType.OximetryArtifact).Samples.RemoveAt(GetSignalBySignalType(OximeterSignalType.OximetryArtifact).Samples.Count - 12)
 
-                errorCount = errorCount - 1
+                signalSampleCount = signalSampleCount - 1
                 numberOfStatesInCurrentSegment = 0
             End If
 
@@ -222,9 +222,9 @@ Public Class OximeterRecordingFile
             InterpretOximeterRecordingSPO2_520(SpO2, pulseRate, IIf(statusByte = 0, String.Empty, Chr(statusByte)))
             AddSignalValueSpO2_520(SpO2, pulseRate, IIf(statusByte = 0, String.Empty, Chr(statusByte)))
 
-            ' With the extra +1 and -1 above, errorCount always equals the number of samples
+            ' With the extra +1 and -1 above, signalSampleCount always equals the number of samples
             ' in each of the three signals.
-            errorCount = errorCount + 1
+            signalSampleCount = signalSampleCount + 1
         Next
 
         '*******Extract pulse data **********
@@ -269,7 +269,7 @@ Public Class OximeterRecordingFile
                         GetSignalBySignalType(OximeterSignalType.Pleth).Samples.RemoveAt(TempIndex + 9)
                         GetSignalBySignalType(OximeterSignalType.Pleth).Samples.RemoveAt(TempIndex + 2)
 
-                        lastByteNumber = lastByteNumber - 11
+                        plethSampleCount = plethSampleCount - 11
                         numberOfStatesInCurrentSegment = 0
                     End If
                     ' At 50, every 125 values become 128 by duplicating segment positions 21,
@@ -285,20 +285,20 @@ Public Class OximeterRecordingFile
                         GetSignalBySignalType(OximeterSignalType.Pleth).Samples.Insert(TempIndex + 20, GetSignalBySignalType(OximeterSignalType.Pleth).Samples(TempIndex + 20))
 
 
-                        lastByteNumber = lastByteNumber + 3
+                        plethSampleCount = plethSampleCount + 3
                         numberOfStatesInCurrentSegment = 0
                     End If
 
-                    ' lastByteNumber tracks the Pulse signal's sample count, including the
+                    ' plethSampleCount tracks the Pleth signal's sample count, including the
                     ' removals and insertions above.
-                    lastByteNumber = lastByteNumber + 1
+                    plethSampleCount = plethSampleCount + 1
                 Next
 
                 'the length should always be right, but in certain study samples it was longer than the two other signals
                 'so cut it down, if it's longer
-                Dim deltaToChDataLength As Integer = lastByteNumber - (ExpectedBlockCount * 32)
+                Dim deltaToChDataLength As Integer = plethSampleCount - (ExpectedBlockCount * 32)
 
-                ' The Pulse signal is forced to exactly ExpectedBlockCount * 32 samples: extra
+                ' The Pleth signal is forced to exactly ExpectedBlockCount * 32 samples: extra
                 ' samples are cut from the end and a shortfall is padded with zeros. For
                 ' example, 960 blocks need 30720 samples.
                 If deltaToChDataLength > 0 Then
@@ -324,7 +324,7 @@ Public Class OximeterRecordingFile
         ' This is samples per expected block; for example, 1000 samples over 960 blocks gives
         ' 1.0417. ExpectedBlockCount must be nonzero: "/" is floating-point division, so zero
         ' gives infinity or NaN instead of an exception.
-        SamplingRate = errorCount / ExpectedBlockCount
+        SamplingRate = signalSampleCount / ExpectedBlockCount
         SamplingRate = Math.Round(SamplingRate, 4)
         GetSignalBySignalType(OximeterSignalType.SpO2).SampleRate = SamplingRate
         GetSignalBySignalType(OximeterSignalType.OximetryArtifact).SampleRate = SamplingRate
