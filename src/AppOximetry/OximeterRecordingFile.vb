@@ -247,7 +247,7 @@ Public Class OximeterRecordingFile
                     numberOfStatesInCurrentSegment = numberOfStatesInCurrentSegment + 1
                     ' Each value is four characters read as an unsigned big-endian number and
                     ' stored negated.
-                    GetSignalBySignalType(OximeterSignalType.Pleth).Samples.Add(0 - calculator(SecondaryRawData, pos, 4))
+                    GetSignalBySignalType(OximeterSignalType.Pleth).Samples.Add(0 - ReadBigEndian(SecondaryRawData, pos, 4))
 
                     ' At 60, every 75 values become 64 by removing segment positions 3, 10,
                     ' 17, 24, 31, 38, 44, 51, 58, 64 and 71.
@@ -308,11 +308,11 @@ Public Class OximeterRecordingFile
 
                 ElseIf deltaToChDataLength < 0 Then
 
-                    Dim ScalableArray As New List(Of Single)
+                    Dim zeroPadding As New List(Of Single)
                     For index As Integer = 1 To Math.Abs(deltaToChDataLength) Step 1
-                        ScalableArray.Add(0)
+                        zeroPadding.Add(0)
                     Next
-                    GetSignalBySignalType(OximeterSignalType.Pleth).Samples.AddRange(ScalableArray)
+                    GetSignalBySignalType(OximeterSignalType.Pleth).Samples.AddRange(zeroPadding)
 
                 End If
 
@@ -351,7 +351,7 @@ Public Class OximeterRecordingFile
     ''' Reads length characters from start as an unsigned big-endian number; for example, codes
     ''' 0, 0, 1, 2 give 258. Asc throws if the range runs past the end of dataStream.
     ''' </summary>
-    Private Function calculator(ByRef dataStream As String, ByVal start As Integer, ByVal length As Integer) As Long
+    Private Function ReadBigEndian(ByRef dataStream As String, ByVal start As Integer, ByVal length As Integer) As Long
         Dim res As Long = 0
         For i As Integer = start + length - 1 To start Step -1
             res = res + Asc(Mid(dataStream, i, 1)) * (256 ^ (start + length - 1 - i))
