@@ -61,7 +61,7 @@ Module ReportUtilities
     End Function
 
     Public Function DeserializeXml(theXMLString As String, theType As Type) As Object
-        Dim XMLDog = New XmlSerializer(theType)
+        Dim serializer = New XmlSerializer(theType)
 
 
         'allow this subroutine to return a blank object
@@ -77,7 +77,7 @@ Module ReportUtilities
             Dim XMLReader = New StringReader(theXMLString)
             Dim XMLText = New XmlTextReader(XMLReader)
             XMLText.XmlResolver = Nothing
-            newDataObject = XMLDog.Deserialize(XMLText)
+            newDataObject = serializer.Deserialize(XMLText)
             XMLText.Close()
             XMLReader.Close()
         End If
@@ -89,11 +89,11 @@ Module ReportUtilities
     Public Function SerializeXml(DataObject As Object) As String
 
 
-        Dim XMLDog = New XmlSerializer(DataObject.[GetType]())
+        Dim serializer = New XmlSerializer(DataObject.[GetType]())
 
         Dim XMLWriter = New StringWriter()
 
-        XMLDog.Serialize(XMLWriter, DataObject)
+        serializer.Serialize(XMLWriter, DataObject)
 
         Dim newXMLString = XMLWriter.ToString()
         XMLWriter.Close()
