@@ -51,7 +51,7 @@ Module ReportUtilities
 
     Public StoragePath As String = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & StringTable.GetString0()
 
-    Public Function ComputeSha1Hash(s As [String]) As String
+    Public Function ComputeSha1Hash(s As String) As String
         Dim bytes = New UnicodeEncoding().GetBytes(s)
 
         Dim sha1 = New SHA1Managed()
@@ -89,7 +89,7 @@ Module ReportUtilities
     Public Function SerializeXml(DataObject As Object) As String
 
 
-        Dim serializer = New XmlSerializer(DataObject.[GetType]())
+        Dim serializer = New XmlSerializer(DataObject.GetType())
 
         Dim XMLWriter = New StringWriter()
 
@@ -123,7 +123,7 @@ Module ReportUtilities
         Dim FS As System.IO.FileStream
         Dim SR As System.IO.StreamReader
         Dim EncryptedString As String
-        Dim DataBytes As [Byte]()
+        Dim DataBytes As Byte()
 
         ResultString = StringTable.GetString1()
 
@@ -201,7 +201,7 @@ Module ReportUtilities
         Dim Buffer As String
         Dim FS As System.IO.FileStream
         Dim SW As StreamWriter
-        Dim DataBytes As [Byte]()
+        Dim DataBytes As Byte()
         Dim pad As Integer
 
         If Encrypt = True Then
@@ -349,7 +349,7 @@ Module ReportUtilities
 
             'assign the value found between the two property name markers...
 
-            sleepData.[GetType]().GetMember(propertyNameString).GetValue(0).SetValue(sleepData, propertySettingArguments) = propertyValueString
+            sleepData.GetType().GetMember(propertyNameString).GetValue(0).SetValue(sleepData, propertySettingArguments) = propertyValueString
 
             'find the next property delimiter....
 
