@@ -561,8 +561,7 @@ Public Class OximeterRecordingFile
             Dim fs As New IO.FileStream(absoluteFilename, IO.FileMode.Create)
             Dim writer As New IO.StreamWriter(fs)
 
-            Dim xmlContent As String = SerializeToXml()
-            writer.Write(xmlContent)
+            writer.Write(SerializeToXml())
 
             writer.Close()
             Return True
