@@ -62,7 +62,7 @@ namespace App.Sync
         /// <summary>Marca como repetidas as sequências de leituras iguais maiores que o limite</summary>
         private void MarkRepeatedRecords()
         {
-            // A run starts only at a non-error reading and grows while Extra, Length and Status
+            // A run starts only at a non-error reading and grows while Saturation, Tenths and Pulse
             // match the run's first reading.
             int runLength = -1;
             int runStart = -1;
@@ -96,8 +96,8 @@ namespace App.Sync
                     continue;
                 }
 
-                bool sameValue = first.Extra() == current.Extra() && first.Length() == current.Length();
-                bool sameStatus = first.Status() == current.Status();
+                bool sameValue = first.Saturation() == current.Saturation() && first.Tenths() == current.Tenths();
+                bool sameStatus = first.Pulse() == current.Pulse();
 
                 if (sameValue & sameStatus)
                 {
@@ -125,7 +125,7 @@ namespace App.Sync
                 return;
 
             for (int index = start; index < start + length; index++)
-                Records()[index].IsRetry(true);
+                Records()[index].IsRepeated(true);
         }
         #endregion
     }

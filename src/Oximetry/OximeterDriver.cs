@@ -75,9 +75,9 @@ namespace Oximetry
         public static bool isLostDataOrNot(this RecordSeries series) { return series.Flagged(); }
         public static bool isEmptyOrNot(this RecordSeries series) { return series.IsStable(); }
         public static bool isEmptyOrNot(this Reading reading) { return reading.IsError(); }
-        public static bool isLostDataOrNot(this Reading reading) { return reading.IsRetry(); }
-        public static int getSpO2Value(this Reading reading) { return reading.Extra(); }
-        public static int getDecimalValue(this Reading reading) { return reading.Length(); }
-        public static int getPR(this Reading reading) { return reading.Status(); }
+        public static bool isLostDataOrNot(this Reading reading) { return reading.IsRepeated(); }
+        public static int getSpO2Value(this Reading reading) { return reading.Saturation(); }
+        public static int getDecimalValue(this Reading reading) { return reading.Tenths(); }
+        public static int getPR(this Reading reading) { return reading.Pulse(); }
     }
 }

@@ -22,8 +22,8 @@ namespace SolroTiaTests {
 
             var series = new RecordSeries(1, readings, true, true, false, false);
 
-            Assert.Equal(Enumerable.Repeat(true, FrameLayout.Timeout + 1), series.Records().Take(FrameLayout.Timeout + 1).Select(r => r.IsRetry()));
-            Assert.DoesNotContain(series.Records().Skip(FrameLayout.Timeout + 1), r => r.IsRetry());
+            Assert.Equal(Enumerable.Repeat(true, FrameLayout.Timeout + 1), series.Records().Take(FrameLayout.Timeout + 1).Select(r => r.IsRepeated()));
+            Assert.DoesNotContain(series.Records().Skip(FrameLayout.Timeout + 1), r => r.IsRepeated());
         }
     }
 }
