@@ -10,7 +10,7 @@ namespace App.Sync
         public const int SuffixSize = 2;
 
         /// <summary>The longest run of equal readings still trusted: 30 s at one reading a second.</summary>
-        public const int Timeout = 30;
+        public const int RepeatLimit = 30;
 
         public const byte StartByte = 0xA5;
         public const int CodeOffset = 1;

@@ -121,7 +121,7 @@ namespace App.Sync
         {
             // Only runs longer than the limit are marked. If the limit were 3, a run of 4 equal
             // readings would be marked and a run of 3 would not.
-            if (length <= FrameLayout.Timeout)
+            if (length <= FrameLayout.RepeatLimit)
                 return;
 
             for (int index = start; index < start + length; index++)

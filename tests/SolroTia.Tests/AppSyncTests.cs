@@ -14,16 +14,16 @@ namespace SolroTiaTests {
 
         [Fact]
         public void RecordSeriesMarksOnlyRunsOfEqualReadingsLongerThanTheLimitAsLost() {
-            var readings = Run(FrameLayout.Timeout + 1, 93, 70)
-                .Concat(Run(FrameLayout.Timeout, 94, 70))
+            var readings = Run(FrameLayout.RepeatLimit + 1, 93, 70)
+                .Concat(Run(FrameLayout.RepeatLimit, 94, 70))
                 .Concat(new[] { new Reading(Night, 0, 0, 0, true) })
                 .Concat(Run(20, 94, 71)).Concat(new[] { new Reading(Night, 0, 0, 0, true) }).Concat(Run(20, 94, 71))
                 .ToList();
 
             var series = new RecordSeries(1, readings, true, true, false, false);
 
-            Assert.Equal(Enumerable.Repeat(true, FrameLayout.Timeout + 1), series.Records().Take(FrameLayout.Timeout + 1).Select(r => r.IsRepeated()));
-            Assert.DoesNotContain(series.Records().Skip(FrameLayout.Timeout + 1), r => r.IsRepeated());
+            Assert.Equal(Enumerable.Repeat(true, FrameLayout.RepeatLimit + 1), series.Records().Take(FrameLayout.RepeatLimit + 1).Select(r => r.IsRepeated()));
+            Assert.DoesNotContain(series.Records().Skip(FrameLayout.RepeatLimit + 1), r => r.IsRepeated());
         }
     }
 }
