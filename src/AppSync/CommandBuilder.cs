@@ -26,10 +26,10 @@ namespace App.Sync
         public byte[] BuildStatusCommand() { return Build(Status, FrameLayout.InfoNumber, new byte[0]); }
 
         /// <summary>"Get FramesInfo": the reply carries the number of stored frames.</summary>
-        public byte[] BuildAbortCommand() { return Build(FramesInfo, FrameLayout.InfoNumber, new byte[0]); }
+        public byte[] BuildFramesInfoCommand() { return Build(FramesInfo, FrameLayout.InfoNumber, new byte[0]); }
 
         /// <summary>"Get Frame": the frame's index goes in the number field.</summary>
-        public byte[] BuildOffsetCommand(int frameIndex) { return Build(Frame, frameIndex, new byte[0]); }
+        public byte[] BuildFrameCommand(int frameIndex) { return Build(Frame, frameIndex, new byte[0]); }
 
         public byte[] BuildResetCommand() { return Build(Reset, FrameLayout.InfoNumber, new byte[0]); }
 

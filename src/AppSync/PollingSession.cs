@@ -192,7 +192,7 @@ namespace App.Sync
             state = ReadState.AwaitingHeader;         // comando atual é o de cabeçalho
 
             // The reply to this command is the 38-byte header handled in HandleHeader.
-            byte[] command = new CommandBuilder().BuildAbortCommand();
+            byte[] command = new CommandBuilder().BuildFramesInfoCommand();
 
             // envia os dados
             port.Write(command, 0, command.Length);
@@ -214,7 +214,7 @@ namespace App.Sync
             buffer.Clear();
 
             // cria a trama do frame
-            byte[] command = new CommandBuilder().BuildOffsetCommand(frameIndex);
+            byte[] command = new CommandBuilder().BuildFrameCommand(frameIndex);
             
             // envia os dados
             port.Write(command, 0, command.Length);
