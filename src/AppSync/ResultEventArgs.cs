@@ -8,18 +8,17 @@ namespace App.Sync
         #region Propriedades
         private SegmentBuilder result;
         /// <summary>
-        /// Returns the downloaded batch, not an exception. Cast to FaultEventArgs to reach the
-        /// exception.
+        /// Returns the downloaded batch; Error gives the exception.
         /// </summary>
-        public new SegmentBuilder Error() { return result;    }
-        private void Error(SegmentBuilder value) { result = value; }
+        public SegmentBuilder Result() { return result; }
+        private void Result(SegmentBuilder value) { result = value; }
         #endregion
 
         #region Métodos Construtores
         public ResultEventArgs(Exception exception) : base(exception) { }
         public ResultEventArgs(SegmentBuilder value) 
         {
-            Error(value);
+            Result(value);
         }
         #endregion
     }

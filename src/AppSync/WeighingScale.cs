@@ -183,10 +183,10 @@ namespace App.Sync
         /// </summary>
         private void OnConfigurationRead(object sender, ReadingEventArgs e) { if (((FaultEventArgs)e).Error() != null) { RaiseFaulted(this, new FaultEventArgs(((FaultEventArgs)e).Error())); return; } Unit(e.Error()); BaudRate(e.BaudRate()); Mode(e.Mode()); Parity(e.Parity()); Version(e.Version()); port.BaudRate = BaudRate(); session = new PollingSession(port); session.AddFinished(new EventHandler<ResultEventArgs>(OnSessionFinished)); session.Start(); }
         /// <summary>
-        /// The cast gives the exception, while e.Error() gives the downloaded batch, which is
+        /// e.Error() gives the exception, while e.Result() gives the downloaded batch, which is
         /// stored before the reset is sent.
         /// </summary>
-        private void OnSessionFinished(object sender, ResultEventArgs e) { if (((FaultEventArgs)e).Error() != null) { RaiseFaulted(this, new FaultEventArgs(((FaultEventArgs)e).Error())); return; } ResetSender reset = new ResetSender(port); LastBatch(e.Error()); reset.AddFailedHandler(new EventHandler<FaultEventArgs>(OnConfigurationDone)); reset.Start(); }
+        private void OnSessionFinished(object sender, ResultEventArgs e) { if (e.Error() != null) { RaiseFaulted(this, new FaultEventArgs(e.Error())); return; } ResetSender reset = new ResetSender(port); LastBatch(e.Result()); reset.AddFailedHandler(new EventHandler<FaultEventArgs>(OnConfigurationDone)); reset.Start(); }
         private void RaiseFaulted(object sender, FaultEventArgs e) { if (faulted != null) faulted(sender, e); }
         /// <summary>
         /// A FaultEventArgs without an error signals that the whole sequence finished.
