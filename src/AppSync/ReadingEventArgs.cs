@@ -6,13 +6,9 @@ namespace App.Sync
     public class ReadingEventArgs : FaultEventArgs 
     {
         #region Propriedades
-        /// <summary>
-        /// This string hides the base Error, so callers cast to FaultEventArgs to read the
-        /// exception.
-        /// </summary>
-        private string error;
-        public new string Error() { return error; }
-        private void Error(string value) { error = value; }
+        private string unit;
+        public string Unit() { return unit; }
+        private void Unit(string value) { unit = value; }
         #endregion
         #region Propriedades
         private string mode;
@@ -46,12 +42,11 @@ namespace App.Sync
         /// </summary>
         public ReadingEventArgs(Exception exception) : base(exception) { }
         /// <summary>
-        /// Success form. The base exception stays null, so the error text here does not count as a
-        /// failure for callers that check the base.
+        /// Success form. The base exception stays null.
         /// </summary>
-        public ReadingEventArgs(string errorText, string modeText, int baudRateValue, string parityText, string versionText, string portNameText)
+        public ReadingEventArgs(string unitText, string modeText, int baudRateValue, string parityText, string versionText, string portNameText)
         {
-            Error(errorText);
+            Unit(unitText);
             Mode(modeText);
             BaudRate(baudRateValue);
             Parity(parityText);

@@ -177,11 +177,10 @@ namespace App.Sync
         }
 
         /// <summary>
-        /// The cast reaches the base exception, because ReadingEventArgs hides Error with a string.
         /// On success the reported rate is applied before the session starts, so the frame requests
         /// go out at that rate.
         /// </summary>
-        private void OnConfigurationRead(object sender, ReadingEventArgs e) { if (((FaultEventArgs)e).Error() != null) { RaiseFaulted(this, new FaultEventArgs(((FaultEventArgs)e).Error())); return; } Unit(e.Error()); BaudRate(e.BaudRate()); Mode(e.Mode()); Parity(e.Parity()); Version(e.Version()); port.BaudRate = BaudRate(); session = new PollingSession(port); session.AddFinished(new EventHandler<ResultEventArgs>(OnSessionFinished)); session.Start(); }
+        private void OnConfigurationRead(object sender, ReadingEventArgs e) { if (e.Error() != null) { RaiseFaulted(this, new FaultEventArgs(e.Error())); return; } Unit(e.Unit()); BaudRate(e.BaudRate()); Mode(e.Mode()); Parity(e.Parity()); Version(e.Version()); port.BaudRate = BaudRate(); session = new PollingSession(port); session.AddFinished(new EventHandler<ResultEventArgs>(OnSessionFinished)); session.Start(); }
         /// <summary>
         /// e.Error() gives the exception, while e.Result() gives the downloaded batch, which is
         /// stored before the reset is sent.
@@ -196,7 +195,7 @@ namespace App.Sync
         /// Time sequence: read the status, switch the rate, wait for the device's response, then
         /// reset. Any failure ends the chain through timeRead.
         /// </summary>
-        private void OnStatusReadForTime(object sender, ReadingEventArgs e) { if (((FaultEventArgs)e).Error() != null) { RaiseTimeRead(this, new FaultEventArgs(((FaultEventArgs)e).Error())); return; } port.BaudRate = e.BaudRate(); ResponseWatcher watcher = new ResponseWatcher(port); watcher.AddFailedHandler(new EventHandler<FaultEventArgs>(OnTimeAcknowledged)); watcher.Start(); }
+        private void OnStatusReadForTime(object sender, ReadingEventArgs e) { if (e.Error() != null) { RaiseTimeRead(this, new FaultEventArgs(e.Error())); return; } port.BaudRate = e.BaudRate(); ResponseWatcher watcher = new ResponseWatcher(port); watcher.AddFailedHandler(new EventHandler<FaultEventArgs>(OnTimeAcknowledged)); watcher.Start(); }
         private void OnTimeAcknowledged(object sender, FaultEventArgs e) { if (e.Error() != null) { RaiseTimeRead(this, new FaultEventArgs(e.Error())); return; } ResetSender reset = new ResetSender(port); reset.AddFailedHandler(new EventHandler<FaultEventArgs>(OnTimeDone)); reset.Start(); }
         private void RaiseTimeRead(object sender, FaultEventArgs e) { if (timeRead != null) timeRead(sender, e); }
         private void OnTimeDone(object sender, FaultEventArgs e) { RaiseTimeRead(this, new FaultEventArgs()); }
@@ -204,7 +203,7 @@ namespace App.Sync
         /// Date sequence: read the status, switch the rate, send the date, send the request with
         /// the same date, then reset. Any failure ends the chain through dateRead.
         /// </summary>
-        private void OnStatusReadForDate(object sender, ReadingEventArgs e) { if (((FaultEventArgs)e).Error() != null) { RaiseDateRead(this, new FaultEventArgs(((FaultEventArgs)e).Error())); return; } port.BaudRate = e.BaudRate(); DateSyncSender dateSender = new DateSyncSender(port); dateSender.AddFailedHandler(new EventHandler<FaultEventArgs>(OnDateSent)); dateSender.Start(date); }
+        private void OnStatusReadForDate(object sender, ReadingEventArgs e) { if (e.Error() != null) { RaiseDateRead(this, new FaultEventArgs(e.Error())); return; } port.BaudRate = e.BaudRate(); DateSyncSender dateSender = new DateSyncSender(port); dateSender.AddFailedHandler(new EventHandler<FaultEventArgs>(OnDateSent)); dateSender.Start(date); }
         private void OnDateSent(object sender, FaultEventArgs e) { if (e.Error() != null) { RaiseDateRead(this, new FaultEventArgs(e.Error())); return; } RequestSender requestSender = new RequestSender(port); requestSender.AddFailed(new EventHandler<FaultEventArgs>(OnDateConfirmed)); requestSender.Send(date); }
         private void OnDateConfirmed(object sender, FaultEventArgs e) { if (e.Error() != null) { RaiseDateRead(this, new FaultEventArgs(e.Error())); return; } ResetSender reset = new ResetSender(port); reset.AddFailedHandler(new EventHandler<FaultEventArgs>(OnDateDone)); reset.Start(); }
         private void RaiseDateRead(object sender, FaultEventArgs e) { if (dateRead != null) dateRead(sender, e); }
@@ -213,7 +212,7 @@ namespace App.Sync
         /// Counter sequence: read the status, switch the rate, send the counter through both
         /// senders in turn, then reset. Any failure ends the chain through counterRead.
         /// </summary>
-        private void OnStatusReadForCounter(object sender, ReadingEventArgs e) { if (((FaultEventArgs)e).Error() != null) { RaiseCounterRead(this, new FaultEventArgs(((FaultEventArgs)e).Error())); return; } port.BaudRate = e.BaudRate(); ClockSyncSender clockSender = new ClockSyncSender(port); clockSender.AddFailedHandler(new EventHandler<FaultEventArgs>(OnCounterSent)); clockSender.Start(counter); }
+        private void OnStatusReadForCounter(object sender, ReadingEventArgs e) { if (e.Error() != null) { RaiseCounterRead(this, new FaultEventArgs(e.Error())); return; } port.BaudRate = e.BaudRate(); ClockSyncSender clockSender = new ClockSyncSender(port); clockSender.AddFailedHandler(new EventHandler<FaultEventArgs>(OnCounterSent)); clockSender.Start(counter); }
         private void OnCounterSent(object sender, FaultEventArgs e) { if (e.Error() != null) { RaiseCounterRead(this, new FaultEventArgs(e.Error())); return; } ModeSyncSender modeSender = new ModeSyncSender(port); modeSender.AddFailedHandler(new EventHandler<FaultEventArgs>(OnCounterConfirmed)); modeSender.Start(counter); }
         private void OnCounterConfirmed(object sender, FaultEventArgs e) { if (e.Error() != null) { RaiseCounterRead(this, new FaultEventArgs(e.Error())); return; } ResetSender reset = new ResetSender(port); reset.AddFailedHandler(new EventHandler<FaultEventArgs>(OnCounterDone)); reset.Start(); }
         private void RaiseCounterRead(object sender, FaultEventArgs e) { if (counterRead != null) counterRead(sender, e); }
