@@ -124,7 +124,7 @@ namespace App.Sync
                 // se o comando for o de cabeçalho
                 case ReadState.AwaitingHeader:
                     // verifica se o TIMER objeto é o mesmo e se a leitura não foi completada
-                    if (sender == (object)timeoutTimer && !responded)
+                    if (sender == timeoutTimer && !responded)
                     {
                         // verifica o número de tentativas
                         if (attempts < maxAttempts)
@@ -137,14 +137,14 @@ namespace App.Sync
                         else
                         {
                             var error = new Exception(Strings.StringTable.StringAt26());
-                            RaiseFinished((object)port, new ResultEventArgs(error));
+                            RaiseFinished(port, new ResultEventArgs(error));
                         }                        
                     }
                     break;
 
                  // se o comando for o de leitura do frame
                 case ReadState.AwaitingBody:
-                    if (sender == (object)timeoutTimer)
+                    if (sender == timeoutTimer)
                     {
                         // verifica o número de tentativas
                         if (attempts < maxAttempts)
@@ -176,7 +176,7 @@ namespace App.Sync
                 default:
                     {
                         var error = new Exception(Strings.StringTable.StringAt27());
-                        RaiseFinished((object)port, new ResultEventArgs(error));
+                        RaiseFinished(port, new ResultEventArgs(error));
                         break;
                     }
             }
@@ -249,7 +249,7 @@ namespace App.Sync
                 Result().Build();
 
                 // Envia evento ao processo principal informando o término do processo de download
-                RaiseFinished((object)port, new ResultEventArgs(Result())); 
+                RaiseFinished(port, new ResultEventArgs(Result())); 
             }
             else
             {
@@ -336,7 +336,7 @@ namespace App.Sync
             if (data.Length != headerSize)
             {
                 var error = new Exception(String.Format(Strings.StringTable.StringAt28(), headerSize, data.Length));
-                RaiseFinished((object)port, new ResultEventArgs(error));
+                RaiseFinished(port, new ResultEventArgs(error));
                 return;
             }
 
@@ -344,7 +344,7 @@ namespace App.Sync
             if (!new FrameCodec().IsValidFrame(data))
             {
                 var error = new Exception(Strings.StringTable.StringAt29());
-                RaiseFinished((object)port, new ResultEventArgs(error));
+                RaiseFinished(port, new ResultEventArgs(error));
                 return;
             }
 
@@ -359,11 +359,11 @@ namespace App.Sync
             Result(new SegmentBuilder(count));
 
             // Informa que o equipamento não possui nenhum pacote e encerra
-            if (this.Result().Total() == 0)
+            if (Result().Total() == 0)
             {
                 // With zero stored frames the session finishes at once with an empty batch, and no
                 // frame is requested.
-                RaiseFinished((object)port, new ResultEventArgs(this.Result()));
+                RaiseFinished(port, new ResultEventArgs(Result()));
                 return;
             }
 
@@ -406,7 +406,7 @@ namespace App.Sync
                 var error = new Exception(String.Format(Strings.StringTable.StringAt30(), Result().Total(), frameIndex));
                 // FF FC at bytes 3 and 4 means the device has no such frame. The whole download
                 // then stops with an error naming the total and the index.
-                RaiseFinished((object)port, new ResultEventArgs(error));
+                RaiseFinished(port, new ResultEventArgs(error));
                 return;
 
             }
