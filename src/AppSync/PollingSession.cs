@@ -398,7 +398,7 @@ namespace App.Sync
             
             // Caso falte algum byte, aguardaremos o próximo evento de recepção. Todos os dados serão inclusos em [buffer]
             // verifica se é a primeira leitura (frame[0]) {FF FC} (possível início do HEADER de um frame válido)
-            if (buffer.Count == 0 && new FrameCodec().Slice(data, 3, 2).SequenceEqual(headerMarker))
+            if (buffer.Count == 0 && new FrameCodec().Slice(data, FrameLayout.NumberOffset, 2).SequenceEqual(headerMarker))
             {
                 // Caso esse frame não exista no equipamento, responderá com FF FC 00 00 FF FC FF FF FF FF FF FF FF FF {Total de frames} FF FF FF FF FF FF FF FF + CRC
 
