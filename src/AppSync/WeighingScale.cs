@@ -108,10 +108,10 @@ namespace App.Sync
         /// <summary>
         /// The port is created here but not opened, so Connect must run before any command.
         /// </summary>
-        public WeighingScale(string nomeSerial)
+        public WeighingScale(string portName)
         {
-            PortName(nomeSerial);
-            port = new SerialPort(nomeSerial);
+            PortName(portName);
+            port = new SerialPort(portName);
             port.ErrorReceived += new SerialErrorReceivedEventHandler(OnErrorReceived);
         }
         #endregion
