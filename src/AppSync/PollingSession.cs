@@ -7,7 +7,7 @@ using System.Globalization;
 
 namespace App.Sync
 {
-    /// <summary>Classe para leitura dos pacotes armazenados no equipamento</summary>
+    /// <summary>Reads the frames stored in the device</summary>
     public class PollingSession : IUpdatable
     {
         #region Enums
@@ -44,16 +44,16 @@ namespace App.Sync
             result = value;
         }
 
-        /// <summary>Lista contendo os bytes de um frame recebido</summary>
+        /// <summary>The bytes of a received frame</summary>
         private List<byte> buffer = new List<byte>();
 
-        /// <summary>Constante de sequência de identificação no cabeçalho</summary>
+        /// <summary>The identifying byte sequence in the header</summary>
         private byte[] headerMarker = { 0xFF, 0xFC };
 
-        /// <summary>Indica se a comunicação foi encerrada</summary>
+        /// <summary>Whether the communication has been closed</summary>
         private bool closed;
 
-        /// <summary>Indica o comando enviado ao equipamento e que está sendo tratado</summary>
+        /// <summary>The command sent to the device whose reply is being handled</summary>
         private ReadState state;
 
         /// <summary>
@@ -101,7 +101,7 @@ namespace App.Sync
             timeoutTimer.Stop();
         }
 
-        /// <summary>Inicializa o contador para timeout da leitura dos bytes</summary>
+        /// <summary>Creates the timer for the read timeout</summary>
         private void CreateTimer()
         {
             // Inicializa o contador
@@ -111,7 +111,7 @@ namespace App.Sync
             timeoutTimer.Elapsed += new ElapsedEventHandler(OnTimeout);
         }
 
-        /// <summary>Evento de timeout da leitura dos bytes</summary>
+        /// <summary>Handles the read timeout</summary>
         private void OnTimeout(object sender, ElapsedEventArgs e)
         {
             // verifica se comunicação foi encerrada
@@ -223,7 +223,7 @@ namespace App.Sync
             timeoutTimer.Start();
         }
 
-        /// <summary>Remove o prefixo e o sufixo de um frame</summary>
+        /// <summary>Removes a frame's prefix and suffix</summary>
         private byte[] StripFrame(byte[] frame)
         {
             // Keeps Length minus PrefixSize minus SuffixSize bytes after the prefix. A frame
@@ -231,7 +231,7 @@ namespace App.Sync
             return frame.Skip(FrameLayout.PrefixSize).Take(frame.Length - FrameLayout.PrefixSize - FrameLayout.SuffixSize).ToArray();
         }
 
-        /// <summary>Trata a obtenção do próximo frame</summary>
+        /// <summary>Moves on to the next frame</summary>
         private void NextFrame()
         {
             // verifica se comunicação foi encerrada
@@ -268,19 +268,19 @@ namespace App.Sync
             }
         }
 
-        /// <summary>Salva o frame encontrado no objeto do equipamento</summary>
+        /// <summary>Saves the received frame in the batch</summary>
         private void SaveFrame()
         {
             Result().Frames().Add(new RecordFrame(frameIndex, buffer.ToArray()));
         }
 
-        /// <summary>Salva mensagem de erro em um frame na interface atual</summary>
+        /// <summary>Saves an error in place of the current frame</summary>
         private void SaveError(PollState errorState)
         {
             Result().Frames().Add(new RecordFrame(frameIndex, errorState));
         }
 
-        /// <summary>Envia o evento de término</summary>
+        /// <summary>Raises the finished event</summary>
         private void RaiseFinished(object sender, ResultEventArgs e)
         {
             // verifica se comunicação foi encerrada
@@ -295,7 +295,7 @@ namespace App.Sync
                 finished(sender, e);
         }
         
-        /// <summary>Evento de leitura dos bytes recebidos dos equipamentos</summary>
+        /// <summary>Handles the bytes received from the device</summary>
         private void OnDataReceived(object sender, SerialDataReceivedEventArgs e)
         {
             // verifica se comunicação foi encerrada

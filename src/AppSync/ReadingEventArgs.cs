@@ -2,7 +2,7 @@ using System;
 
 namespace App.Sync 
 {
-    /// <summary>Evento efetuado na leitura da configuração do equipamento; caso um erro ocorra, contém uma exceção</summary>
+    /// <summary>Event raised when the device's configuration is read; if an error occurs, it carries an exception</summary>
     public class ReadingEventArgs : FaultEventArgs 
     {
         #region Propriedades

@@ -59,7 +59,7 @@ namespace App.Sync
         #endregion
 
         #region Métodos Privados
-        /// <summary>Marca como repetidas as sequências de leituras iguais maiores que o limite</summary>
+        /// <summary>Marks as repeated the runs of equal readings longer than the limit</summary>
         private void MarkRepeatedRecords()
         {
             // A run starts only at a non-error reading and grows while Saturation, Tenths and Pulse
@@ -116,7 +116,7 @@ namespace App.Sync
             }
         }
 
-        /// <summary>Marca as leituras da sequência caso ela ultrapasse o limite</summary>
+        /// <summary>Marks the run's readings if it is longer than the limit</summary>
         private void FlagRun(int start, int length)
         {
             // Only runs longer than the limit are marked. If the limit were 3, a run of 4 equal

@@ -2,7 +2,7 @@ using System;
 
 namespace App.Sync 
 {
-    /// <summary>Evento que contém uma exceção ou o resultado da leitura dos pacotes</summary>
+    /// <summary>Event that carries an exception or the result of reading the frames</summary>
     public class ResultEventArgs : FaultEventArgs 
     {
         #region Propriedades

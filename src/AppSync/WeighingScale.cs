@@ -61,7 +61,7 @@ namespace App.Sync
 
         private SerialPort port;
 
-        /// <summary>Variável que determina se uma conexão serial foi efetuada alguma vez</summary>
+        /// <summary>Whether a serial connection was ever made</summary>
         private bool connected;
         private DateTime date;
         private uint counter;
@@ -87,7 +87,7 @@ namespace App.Sync
         #endregion
 
         #region Propriedades Comandos
-        /// <summary>Variável que determina se a conexão encontra-se aberta ou ainda não foi efetuada</summary>
+        /// <summary>Whether the connection is open or has not been made yet</summary>
         public bool IsReady() { return (connected ? port.IsOpen : true); }
         #endregion
 
@@ -162,7 +162,7 @@ namespace App.Sync
         }
 
         /// <summary>
-        /// Método para o encerramento da sessão de leitura de pacotes.
+        /// Ends the session that reads the frames.
         /// </summary>
         private void StopSession()
         {
