@@ -66,12 +66,12 @@ namespace App.Sync
         /// Set when any reply to the current request arrives. A header timeout while this is set
         /// does nothing; a frame timeout retries whether or not part of the frame came.
         /// </summary>
-        private bool responded;            // flag para informar se a resposta do equipamento foi recebida
+        private bool responded;            // whether the device's reply was received
 
         /// <summary>
         /// With three retries a request is sent at most four times before the session gives up.
         /// </summary>
-        private int maxAttempts = 3;                // número de tentativas de leitura
+        private int maxAttempts = 3;                // number of read retries
         #endregion
 
         #region Construtoras
@@ -82,8 +82,8 @@ namespace App.Sync
         public PollingSession(SerialPort serial)
         {
             port = serial;
-            port.DataReceived += new SerialDataReceivedEventHandler(OnDataReceived); // atribui o evento de leitura geral da porta serial
-            CreateTimer(); // Inicializa o contador de timeout de leitura
+            port.DataReceived += new SerialDataReceivedEventHandler(OnDataReceived); // subscribes to the serial port's data event
+            CreateTimer(); // creates the read timeout timer
         }
         #endregion
 
@@ -182,7 +182,7 @@ namespace App.Sync
             }
         }
 
-        // Trata o envio do comando Get FramesInfo
+        // Sends the Get FramesInfo command
         private void RequestHeader()
         {
             // verifica se comunicação foi encerrada
@@ -201,7 +201,7 @@ namespace App.Sync
             timeoutTimer.Start();
         }
 
-        // Trata o envio do comando Get Frame
+        // Sends the Get Frame command
         private void RequestFrame()
         {
             // verifica se comunicação foi encerrada
@@ -379,7 +379,7 @@ namespace App.Sync
             RequestFrame();
         }
 
-        // evento que trata a leitura de um frame
+        // Handles the reading of a frame
         private void HandleFrame(byte[] data)
         {
             // Informa que o pacote retornou
@@ -442,7 +442,7 @@ namespace App.Sync
             }
         }
 
-        // Finaliza o objeto
+        // Closes the session
         public void Update()
         {
             // Makes every later handler and request return at once, including a timer that fires

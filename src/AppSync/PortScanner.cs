@@ -48,7 +48,7 @@ namespace App.Sync
                     }
                 }
             }
-            catch (Exception) { } //Erro na busca, por exemplo uma porta que perdeu o acesso, placa pci COM com algum problema, etc.
+            catch (Exception) { } //Search error, for example a port that lost access, a faulty PCI COM card, etc.
 
             return ports;
         }

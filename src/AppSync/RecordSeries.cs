@@ -75,7 +75,7 @@ namespace App.Sync
 
                 if (first == null)
                 {
-                    // inicia uma nova sequência somente com leituras sem erro
+                    // a new run starts only with a reading without error
                     if (!current.IsError())
                     {
                         runLength = 1;
@@ -88,7 +88,7 @@ namespace App.Sync
                 // An error reading closes the run before it and does not join any run.
                 if (current.IsError())
                 {
-                    // uma leitura com erro encerra a sequência atual
+                    // a reading with an error ends the current run
                     FlagRun(runStart, runLength);
                     runLength = -1;
                     runStart = -1;
