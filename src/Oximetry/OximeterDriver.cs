@@ -9,7 +9,7 @@ namespace Oximetry
     /// </summary>
     public class OximeterDriver : WeighingScale
     {
-        /// <summary>The outcome of a download (StartDevice): a null Recordings() is success.</summary>
+        /// <summary>The outcome of a download (StartDevice): a null Error() is success.</summary>
         public event EventHandler<OximeterEventArgs> OnUpdate;
 
         /// <summary>The driver reports no single recording, so this is never raised.</summary>
@@ -53,11 +53,10 @@ namespace Oximetry
         private void Completed(object sender, FaultEventArgs e) { if (OnRecordingsCompleted != null) OnRecordingsCompleted(this, new OximeterEventArgs(e.Error())); }
     }
 
-    /// <summary>The outcome of a driver command: Recordings() is its error, null on success.</summary>
+    /// <summary>The outcome of a driver command: Error() is its error, null on success.</summary>
     public class OximeterEventArgs : FaultEventArgs
     {
         public OximeterEventArgs(Exception error) : base(error) { }
-        public Exception Recordings() { return Error(); }
     }
 
     public class DeviceScanner : PortScanner

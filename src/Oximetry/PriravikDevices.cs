@@ -177,9 +177,9 @@ namespace Oximetry
 
         private void OxiDevice_OnUpdate(object sender, OximeterEventArgs e)
         {
-            // The list is rebuilt only when the event carries no recordings. The rebuild runs
+            // The list is rebuilt only when the event carries no error. The rebuild runs
             // before subscribers are notified so they can read the fresh list.
-            if (e.Recordings() == null)
+            if (e.Error() == null)
             {
                 MakeInternalRecordings();
             }

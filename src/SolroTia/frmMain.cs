@@ -76,7 +76,7 @@ namespace SolroTia
             if (serial != null)
             {
                 // The serial oximeter lists its recordings once they are downloaded.
-                serial.RecordingsUpdated += (s, e) => BeginInvoke((Action)(() => { if (e.Recordings() == null && Global.CurrentOximeter == serial) LoadRecordings(serial); }));
+                serial.RecordingsUpdated += (s, e) => BeginInvoke((Action)(() => { if (e.Error() == null && Global.CurrentOximeter == serial) LoadRecordings(serial); }));
                 serial.StartDevice();
             }
             else

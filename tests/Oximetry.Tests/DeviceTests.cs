@@ -25,7 +25,7 @@ namespace OximetryTests
         static Exception Download(OximeterDevice device)
         {
             var outcome = new TaskCompletionSource<Exception>();
-            device.RecordingsUpdated += (sender, e) => outcome.TrySetResult(e.Recordings());
+            device.RecordingsUpdated += (sender, e) => outcome.TrySetResult(e.Error());
             Assert.True(device.IsConnected);
             device.StartDevice();
             return Outcome(outcome);
@@ -35,7 +35,7 @@ namespace OximetryTests
         static Exception Command(OximeterDevice device, Action command)
         {
             var outcome = new TaskCompletionSource<Exception>();
-            EventHandler<OximeterEventArgs> handler = (sender, e) => outcome.TrySetResult(e.Recordings());
+            EventHandler<OximeterEventArgs> handler = (sender, e) => outcome.TrySetResult(e.Error());
             device.StatusChanged += handler;
             command();
             var error = Outcome(outcome);
