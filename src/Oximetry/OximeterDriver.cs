@@ -25,14 +25,6 @@ namespace Oximetry
             AddCounterRead(Completed);
         }
 
-        /// <summary>The frames and recordings of the last download.</summary>
-        public SegmentBuilder Commander { get { return LastBatch(); } }
-
-        /// <summary>Opens the port if it is not open; every command needs it open.</summary>
-        public bool ListenerRunning() { return Connect(); }
-
-        public bool updateAllClocks() { return IsReady(); }
-
         public void SetDateTimeClock(DateTime value) { SetDate(value); }
 
         public void RemoveRecordings() { ReadStatus(); }

@@ -72,7 +72,7 @@ namespace Oximetry
         {
             get
             {
-                return Device.ListenerRunning();
+                return Device.Connect();
             }
         }
 
@@ -158,7 +158,7 @@ namespace Oximetry
         public event EventHandler<OximeterEventArgs> RecordingsUpdated;
         public bool IsMonitoring()
         {
-            return Device.updateAllClocks();
+            return Device.IsReady();
         }
 
         public void ResetDevice()
@@ -195,7 +195,7 @@ namespace Oximetry
             // The list is replaced, not merged, so a list a caller already got from GetRecordings
             // keeps the older set.
             _recordings = new List<IOximeterRecording>();
-            foreach (RecordingData newRecording in Device.Commander.GetRecordings())
+            foreach (RecordingData newRecording in Device.LastBatch().GetRecordings())
             {
                 IOximeterRecording newInternalRecording = new OximeterRecording(newRecording);
                 _recordings.Add(newInternalRecording);
