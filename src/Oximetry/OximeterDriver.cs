@@ -16,7 +16,7 @@ namespace Oximetry
         public event EventHandler<OximeterEventArgs> OnRecordingRead;
 
         /// <summary>The outcome of setting the clock, erasing or setting the counter.</summary>
-        public event EventHandler<OximeterEventArgs> OnRecordingsCompleted;
+        public event EventHandler<OximeterEventArgs> OnCommandCompleted;
 
         public OximeterDriver(string portName) : base(portName)
         {
@@ -33,7 +33,7 @@ namespace Oximetry
         /// Downloads the recordings. The handler is attached again each time, because a port error
         /// drops every handler of the download's outcome.
         /// </summary>
-        public void ToggleHandledMode()
+        public void DownloadRecordings()
         {
             RemoveFaulted(Updated);
             AddFaulted(Updated);
@@ -42,7 +42,7 @@ namespace Oximetry
 
         private void Updated(object sender, FaultEventArgs e) { if (OnUpdate != null) OnUpdate(this, new OximeterEventArgs(e.Error())); }
 
-        private void Completed(object sender, FaultEventArgs e) { if (OnRecordingsCompleted != null) OnRecordingsCompleted(this, new OximeterEventArgs(e.Error())); }
+        private void Completed(object sender, FaultEventArgs e) { if (OnCommandCompleted != null) OnCommandCompleted(this, new OximeterEventArgs(e.Error())); }
     }
 
     /// <summary>The outcome of a driver command: Error() is its error, null on success.</summary>

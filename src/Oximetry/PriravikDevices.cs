@@ -31,11 +31,11 @@ namespace Oximetry
             // and any member that uses Device then throws NullReferenceException.
             Device.OnUpdate += new EventHandler<OximeterEventArgs>(OxiDevice_OnUpdate);
             Device.OnRecordingRead += new EventHandler<OximeterEventArgs>(OxiDevice_OnRecordingRead);
-            Device.OnRecordingsCompleted += new EventHandler<OximeterEventArgs>(OxiDevice_OnRecordingsCompleted);
+            Device.OnCommandCompleted += new EventHandler<OximeterEventArgs>(OxiDevice_OnCommandCompleted);
         }
         #endregion
 
-        void OxiDevice_OnRecordingsCompleted(object sender, OximeterEventArgs e)
+        void OxiDevice_OnCommandCompleted(object sender, OximeterEventArgs e)
         {
             if (StatusChanged != null)
                 StatusChanged(this, e);
@@ -168,7 +168,7 @@ namespace Oximetry
 
         public void StartDevice()
         {
-            Device.ToggleHandledMode();
+            Device.DownloadRecordings();
         }
 
         public event EventHandler<OximeterEventArgs> DataAvailable;
