@@ -117,13 +117,13 @@ namespace Oximetry
 
         /// <summary>Obtains recordings for the selected sleepstudy, maps them to the IOximeterRecordings. </summary>
         /// <returns>List of IOximeterRecordings.</returns>
-        public override List<IOximeterRecording> GetAndInterpretRecordings(SleepStudy DeviceRecording)
+        public override List<IOximeterRecording> GetAndInterpretRecordings(SleepStudy study)
         {
             List<IOximeterRecording> RecordingsToReturn = new List<IOximeterRecording>();
 
             // Yields one entry per study recording, in the study's order. Recordings that share a
             // start time resolve to the same internal instance.
-            foreach (IOximeterRecording recording in DeviceRecording.Recordings)
+            foreach (IOximeterRecording recording in study.Recordings)
                 RecordingsToReturn.Add(GetRecordingByStartTime(recording.StartTime));
 
             return RecordingsToReturn;
@@ -225,16 +225,16 @@ namespace Oximetry
         {
             _signals = new List<OximeterSignal>();
             OximeterSignal SpO2Signal = new OximeterSignal(OximeterSignalType.SPO2);
-            OximeterSignal PRValue = new OximeterSignal(OximeterSignalType.Pulse);
-            OximeterSignal QualityValue = new OximeterSignal(OximeterSignalType.OximetryArtifact);
+            OximeterSignal PulseSignal = new OximeterSignal(OximeterSignalType.Pulse);
+            OximeterSignal QualitySignal = new OximeterSignal(OximeterSignalType.OximetryArtifact);
 
             SpO2Signal.SampleRate = 1;
-            PRValue.SampleRate = 1;
-            QualityValue.SampleRate = 1;
+            PulseSignal.SampleRate = 1;
+            QualitySignal.SampleRate = 1;
 
             _signals.Add(SpO2Signal);
-            _signals.Add(PRValue);
-            _signals.Add(QualityValue);
+            _signals.Add(PulseSignal);
+            _signals.Add(QualitySignal);
 
             foreach (SignalSample RecordEntry in _header.getDatas())
             {
@@ -256,17 +256,17 @@ namespace Oximetry
                     PREntry = RecordEntry.getPR();
                 }
                 SpO2Signal.Samples.Add(spo2Entry);
-                PRValue.Samples.Add((float)PREntry);
+                PulseSignal.Samples.Add((float)PREntry);
 
                 // Quality is 3 whenever either value is zero, including a real zero reading.
                 // Otherwise it is 0.
                 if (spo2Entry == 0 || PREntry == 0)
                 {
-                    QualityValue.Samples.Add(3);
+                    QualitySignal.Samples.Add(3);
                 }
                 else
                 {
-                    QualityValue.Samples.Add(0);
+                    QualitySignal.Samples.Add(0);
                 }
             }
         }
