@@ -24,9 +24,9 @@ namespace Oximetry
         {
         }
 
-        public OximeterDevice(OximeterDriver d)
+        public OximeterDevice(OximeterDriver driver)
         {
-            Device = d;
+            Device = driver;
             // Handlers are attached only here, so the parameterless constructor leaves Device null
             // and any member that uses Device then throws NullReferenceException.
             Device.OnUpdate += new EventHandler<OximeterEventArgs>(OxiDevice_OnUpdate);
@@ -205,15 +205,15 @@ namespace Oximetry
 
     public class OximeterRecording: IOximeterRecording
     {
-        RecordingData _header;
+        RecordingData _recording;
 
-        public OximeterRecording(RecordingData header)
+        public OximeterRecording(RecordingData recording)
         {
-            _header = header;
-            this.StartTime = header.getStartTime();
-            this.EndTime = header.getEndTime();
+            _recording = recording;
+            this.StartTime = recording.getStartTime();
+            this.EndTime = recording.getEndTime();
             // A recording flagged as lost-data or empty is reported as possibly incomplete.
-            this.HasPotentialDataLoss = header.isLostDataOrNot() || header.isEmptyOrNot();
+            this.HasPotentialDataLoss = recording.isLostDataOrNot() || recording.isEmptyOrNot();
             MakeSignals();
         }
 
@@ -236,7 +236,7 @@ namespace Oximetry
             _signals.Add(PulseSignal);
             _signals.Add(QualitySignal);
 
-            foreach (SignalSample RecordEntry in _header.getDatas())
+            foreach (SignalSample RecordEntry in _recording.getDatas())
             {
                 float spo2Entry;
                 int PREntry;
