@@ -149,8 +149,7 @@ namespace Oximetry
             List<string> connected = new DeviceScanner().GetConnectedComPorts();
             for (int i = 0; i < connected.Count; i++ )
             {
-                OximeterDevice newDevice = new OximeterDevice(new OximeterDriver(connected[i]));
-                Devices.Add(newDevice);
+                Devices.Add(new OximeterDevice(new OximeterDriver(connected[i])));
             }
             return Devices;
         }
@@ -197,8 +196,7 @@ namespace Oximetry
             _recordings = new List<IOximeterRecording>();
             foreach (RecordingData newRecording in Device.LastBatch().GetRecordings())
             {
-                IOximeterRecording newInternalRecording = new OximeterRecording(newRecording);
-                _recordings.Add(newInternalRecording);
+                _recordings.Add(new OximeterRecording(newRecording));
             }
         }
     }
@@ -256,7 +254,7 @@ namespace Oximetry
                     PREntry = RecordEntry.getPR();
                 }
                 SpO2Signal.Samples.Add(spo2Entry);
-                PulseSignal.Samples.Add((float)PREntry);
+                PulseSignal.Samples.Add(PREntry);
 
                 // Quality is 3 whenever either value is zero, including a real zero reading.
                 // Otherwise it is 0.
