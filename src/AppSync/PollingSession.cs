@@ -17,14 +17,14 @@ namespace App.Sync
         private enum ReadState { Idle, AwaitingHeader, AwaitingBody }
         #endregion
 
-        #region Eventos
+        #region Events
         private EventHandler<ResultEventArgs> finished;
 
         public void AddFinished(EventHandler<ResultEventArgs> handler) { finished = (EventHandler<ResultEventArgs>)Delegate.Combine(finished, handler); }
         public void RemoveFinished(EventHandler<ResultEventArgs> handler) { finished = (EventHandler<ResultEventArgs>)Delegate.Remove(finished, handler); }
         #endregion
 
-        #region Propriedades
+        #region Properties
                     
         private SerialPort port;
         /// <summary>
@@ -74,7 +74,7 @@ namespace App.Sync
         private int maxAttempts = 3;                // number of read retries
         #endregion
 
-        #region Construtoras
+        #region Constructors
         /// <summary>
         /// The session listens as soon as it is constructed. Update or the finish event
         /// unsubscribes it.
@@ -87,52 +87,52 @@ namespace App.Sync
         }
         #endregion
 
-        #region Métodos Públicos
+        #region Public Methods
         public void Start() { RequestHeader(); }
         #endregion
 
 
         private void StopTimer()
         {
-            // remove o evento do timeout de leitura do contador inicial
+            // Unsubscribes the read timeout handler from the timer
             timeoutTimer.Elapsed -= new ElapsedEventHandler(OnTimeout);
 
-            // Para e encerra o timeout de leitura
+            // Stops the read timeout timer
             timeoutTimer.Stop();
         }
 
         /// <summary>Creates the timer for the read timeout</summary>
         private void CreateTimer()
         {
-            // Inicializa o contador
+            // Creates the timer, which fires once after 2 s
             timeoutTimer = new System.Timers.Timer(2000) { AutoReset = false };
 
-            // atribuição do evento de leitura no timeout do contador
+            // Subscribes the read timeout handler to the timer
             timeoutTimer.Elapsed += new ElapsedEventHandler(OnTimeout);
         }
 
         /// <summary>Handles the read timeout</summary>
         private void OnTimeout(object sender, ElapsedEventArgs e)
         {
-            // verifica se comunicação foi encerrada
+            // Returns if the communication has been closed
             if (closed)
                 return;
 
-            // Caso o serial tenha recebido dados e o timeout tenha ocorrido, interrompe a leitura enviando um evento de FALHA
+            // A timeout resends the request up to maxAttempts times; after that a header fails the session, and a frame is kept or saved as an error
             switch (state)
             { 
-                // se o comando for o de cabeçalho
+                // If the command is the header request
                 case ReadState.AwaitingHeader:
-                    // verifica se o TIMER objeto é o mesmo e se a leitura não foi completada
+                    // Checks that the sender is the current timer and that no reply has arrived
                     if (sender == timeoutTimer && !responded)
                     {
-                        // verifica o número de tentativas
+                        // Checks the number of retries
                         if (attempts < maxAttempts)
                         {
                             // Header retries resend the same request without touching the frame
                             // counter.
                             attempts++;
-                            RequestHeader();    // chama outra vez o comando
+                            RequestHeader();    // sends the command again
                         }
                         else
                         {
@@ -142,15 +142,15 @@ namespace App.Sync
                     }
                     break;
 
-                 // se o comando for o de leitura do frame
+                 // If the command is the frame request
                 case ReadState.AwaitingBody:
                     if (sender == timeoutTimer)
                     {
-                        // verifica o número de tentativas
+                        // Checks the number of retries
                         if (attempts < maxAttempts)
                         {
                             attempts++;
-                            RequestFrame();        // chama outra vez o comando
+                            RequestFrame();        // sends the command again
                         }
                         else
                         {
@@ -185,41 +185,41 @@ namespace App.Sync
         // Sends the Get FramesInfo command
         private void RequestHeader()
         {
-            // verifica se comunicação foi encerrada
+            // Returns if the communication has been closed
             if (closed)
                 return;
 
-            state = ReadState.AwaitingHeader;         // comando atual é o de cabeçalho
+            state = ReadState.AwaitingHeader;         // the current command is the header request
 
             // The reply to this command is the 38-byte header handled in HandleHeader.
             byte[] command = new CommandBuilder().BuildFramesInfoCommand();
 
-            // envia os dados
+            // Sends the command
             port.Write(command, 0, command.Length);
 
-            // inicializa o timer para ativar o timeout de leitura (cronômetro Timer)
+            // Starts the read timeout timer
             timeoutTimer.Start();
         }
 
         // Sends the Get Frame command
         private void RequestFrame()
         {
-            // verifica se comunicação foi encerrada
+            // Returns if the communication has been closed
             if (closed)
                 return;
 
-            state = ReadState.AwaitingBody;      // comando atual é o de leitura do frame
+            state = ReadState.AwaitingBody;      // the current command is the frame request
 
-            // limpa a lista anterior
+            // Clears the bytes received before
             buffer.Clear();
 
-            // cria a trama do frame
+            // Builds the request for the frame
             byte[] command = new CommandBuilder().BuildFrameCommand(frameIndex);
             
-            // envia os dados
+            // Sends the command
             port.Write(command, 0, command.Length);
 
-            // inicializa o timer para ativar o timeout de leitura (cronômetro Timer)
+            // Starts the read timeout timer
             timeoutTimer.Start();
         }
 
@@ -234,36 +234,36 @@ namespace App.Sync
         /// <summary>Moves on to the next frame</summary>
         private void NextFrame()
         {
-            // verifica se comunicação foi encerrada
+            // Returns if the communication has been closed
             if (closed)
                 return;
 
-            // Incrementa número do frame
+            // Increments the frame index
             frameIndex++;
 
-            // contador de frames acabou, supõe não ter mais frames
+            // The frame count is reached, so no frames are left
             if (frameIndex == Result().Total())
             {
                 // Reached only when frameIndex equals Total. With a Total of 5, frames 0 to 4 have
                 // each been saved or recorded as errors by this point.
                 Result().Build();
 
-                // Envia evento ao processo principal informando o término do processo de download
+                // Raises the finished event to report that the download is done
                 RaiseFinished(port, new ResultEventArgs(Result())); 
             }
             else
             {
-                // Desliga o timer de atualização do porcesso
+                // Stops the read timeout timer and unsubscribes from it
                 StopTimer();
 
-                // Reinicia o contador para o timeout
+                // Creates a new read timeout timer
                 CreateTimer();
 
                 // Cleared before the request so the new timer measures silence for this frame
                 // only.
                 responded = false;
 
-                // Inicia a busca do próximo pacote
+                // Requests the next frame
                 RequestFrame();
             }
         }
@@ -283,7 +283,7 @@ namespace App.Sync
         /// <summary>Raises the finished event</summary>
         private void RaiseFinished(object sender, ResultEventArgs e)
         {
-            // verifica se comunicação foi encerrada
+            // Returns if the communication has been closed
             if (closed)
                 return;
 
@@ -298,24 +298,24 @@ namespace App.Sync
         /// <summary>Handles the bytes received from the device</summary>
         private void OnDataReceived(object sender, SerialDataReceivedEventArgs e)
         {
-            // verifica se comunicação foi encerrada
+            // Returns if the communication has been closed
             if (closed)
                 return;
 
-            // caso a porta esteja vazia, cancela o tratamento do pacote
+            // Returns if the port has no bytes to read
             if (port.BytesToRead == 0)
                 return;
 
-            // volta ao número 0 de tentativas, pois recebeu os dados
+            // Resets the retries to 0, since data arrived
             attempts = 0;
             
-            // armazena os bytes recebidos em um buffer de dados
+            // Reads the received bytes into a new array
             byte[] data = new byte[port.BytesToRead];
             // The array is sized from BytesToRead at this moment, and bytes arriving later are
             // handled by the next event.
             new FrameCodec().ReadExactly(port, data);
             
-            // trata a trama recebida
+            // Handles the data as a header reply when one is awaited, otherwise as frame data
             if (state == ReadState.AwaitingHeader)    
                 HandleHeader(data);
             else
@@ -325,14 +325,14 @@ namespace App.Sync
 
         private void HandleHeader(byte[] data)
         {
-            // Informa que a leitura do pacote retornou
+            // Records that a reply arrived
             responded = true;
             
             // The header must arrive within one event. A reply split across two events fails the
             // length check.
-            int headerSize = 0x26; // 38 bytes de Header
+            int headerSize = 0x26; // 38-byte header
 
-            // caso o número de bytes seja muito pequeno
+            // If the byte count is not the header size
             if (data.Length != headerSize)
             {
                 var error = new Exception(String.Format(Strings.StringTable.StringAt28(), headerSize, data.Length));
@@ -340,7 +340,7 @@ namespace App.Sync
                 return;
             }
 
-            // verifica se o header do frame é válido
+            // Checks that the header is a valid frame (start byte and CRC)
             if (!new FrameCodec().IsValidFrame(data))
             {
                 var error = new Exception(Strings.StringTable.StringAt29());
@@ -348,17 +348,17 @@ namespace App.Sync
                 return;
             }
 
-            // Caso esteja correto, inicia a consulta para obter o número de frames armazenado
-            // Cabeçalho inicial
+            // If it is valid, reads the number of stored frames from it
+            // The header as hex text
             string hex = new FrameCodec().ToHexString(data);
 
-            // Recupera o número de frames
+            // Gets the number of frames from the first 4 bytes of the body
             int count = new FrameCodec().ParseHex(hex.Substring(14, 8));
 
-            // Inicia o contador de frames
+            // Creates the batch for that number of frames
             Result(new SegmentBuilder(count));
 
-            // Informa que o equipamento não possui nenhum pacote e encerra
+            // Reports that the device holds no frames and finishes
             if (Result().Total() == 0)
             {
                 // With zero stored frames the session finishes at once with an empty batch, and no
@@ -367,42 +367,42 @@ namespace App.Sync
                 return;
             }
 
-            // desliga e limpa o timer de timeout de leitura
+            // Stops the read timeout timer and unsubscribes from it
             StopTimer();
 
-            // reinicia o contador de timeout de leitura
+            // Creates a new read timeout timer
             CreateTimer();
 
             responded = false;
 
-            // Inicia a busca do próximo pacote
+            // Requests the first frame
             RequestFrame();
         }
 
         // Handles the reading of a frame
         private void HandleFrame(byte[] data)
         {
-            // Informa que o pacote retornou
+            // Records that a reply arrived
             responded = true;
 
-            // verifica se é a primeira leitura (e se o número de bytes não é válido)
+            // Checks for a first chunk too short to be a frame
             if (buffer.Count == 0 && data.Length < FrameLayout.PrefixSize + FrameLayout.SuffixSize)
             {
                 // A first chunk too short to hold prefix and suffix is recorded as an error and
                 // still counted, so the download continues with the next frame.
                 SaveError(PollState.Finished);
-                NextFrame();        // se é o último, envia evento informando término do processo de download
+                NextFrame();        // requests the next frame, or after the last one raises the finished event
                 return;
             }
 
             
-            // Caso falte algum byte, aguardaremos o próximo evento de recepção. Todos os dados serão inclusos em [buffer]
-            // verifica se é a primeira leitura (frame[0]) {FF FC} (possível início do HEADER de um frame válido)
+            // If bytes are missing, the next receive event brings them. All the data is gathered in buffer
+            // Checks whether the first chunk has FF FC in the number field (bytes 3 and 4), which marks a reply that is not a data frame
             if (buffer.Count == 0 && new FrameCodec().Slice(data, FrameLayout.NumberOffset, 2).SequenceEqual(headerMarker))
             {
-                // Caso esse frame não exista no equipamento, responderá com FF FC 00 00 FF FC FF FF FF FF FF FF FF FF {Total de frames} FF FF FF FF FF FF FF FF + CRC
+                // A device without this frame replies with FF FC (InfoNumber) in the number field instead of the index
 
-                // Caso a mensagem recebida contenha este caracter, indica que o pacote não está no equipamento e o processo deve ser interrompido e informado erro ao programa principal
+                // Such a reply means the frame is not on the device, so the download stops and reports an error through the finished event
                 var error = new Exception(String.Format(Strings.StringTable.StringAt30(), Result().Total(), frameIndex));
                 // FF FC at bytes 3 and 4 means the device has no such frame. The whole download
                 // then stops with an error naming the total and the index.
@@ -411,34 +411,34 @@ namespace App.Sync
 
             }
 
-            // Obtém o HEADER DO FRAME para buscar o número de bytes a receber
+            // Reads the frame's header to get the number of bytes to receive
             if (buffer.Count == 0)
             {
                 // Only the first chunk of a frame carries the length, and later chunks are
                 // appended without parsing.
                 string hex = new FrameCodec().ToHexString(data);
 
-                // Tamanho total do pacote, em hexadecimal, nos caracteres 10 a 13 do cabeçalho
+                // Body length, excluding prefix and suffix, from hex characters 10 to 13 (bytes 5 and 6)
                 expectedLength = Int32.Parse(hex.Substring(10, 4), NumberStyles.HexNumber);
             }
 
             buffer.AddRange(data);
 
-            // Caso a quantidade de bytes recebidos CONTINUE faltando.. aguardar a leitura do próximo evento. Se o Contador ele finalizará o processo com os dados incompletos/frame inválido.
+            // While bytes are missing, waits for the next event. A timeout requests the frame again, and after the last retry the frame is kept only if valid
             if (buffer.Count - FrameLayout.PrefixSize - FrameLayout.SuffixSize == expectedLength)
             {
-                // Verifica se o CRC é válido
+                // Checks that the frame is valid (start byte and CRC)
                 if (new FrameCodec().IsValidFrame(buffer.ToArray()))
                 {
-                    // Salva o frame e continua a leitura
+                    // Saves the frame and goes on reading
                     SaveFrame();
                 }
                 else
-                    SaveError(PollState.Active);       // Salva o Frame como inválido e continua a leitura dos outros
+                    SaveError(PollState.Active);       // Saves an error for the frame and goes on with the others
 
                 // Advances only on an exact length match. Otherwise the frame waits for more data
                 // or for the timeout.
-                NextFrame();    // se é o último, envia evento informando término do processo de download
+                NextFrame();    // requests the next frame, or after the last one raises the finished event
             }
         }
 

@@ -7,15 +7,15 @@ namespace App.Sync
 {
     public class PortScanner
     {
-        #region Propriedades
+        #region Properties
         private string deviceName = Strings.StringTable.StringAt20();
         #endregion
 
-        #region Construtoras
+        #region Constructors
         public PortScanner() { }
         #endregion
 
-        #region Métodos Públicos
+        #region Public Methods
         /// <summary>
         /// Every exception is swallowed, so a failed WMI query yields an empty or partial list.
         /// </summary>

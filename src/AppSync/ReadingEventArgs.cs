@@ -5,38 +5,38 @@ namespace App.Sync
     /// <summary>Event raised when the device's configuration is read; if an error occurs, it carries an exception</summary>
     public class ReadingEventArgs : FaultEventArgs 
     {
-        #region Propriedades
+        #region Properties
         private string unit;
         public string Unit() { return unit; }
         private void Unit(string value) { unit = value; }
         #endregion
-        #region Propriedades
+        #region Properties
         private string mode;
         public string Mode() { return mode; }
         private void Mode(string value) { mode = value; }
         #endregion
-        #region Propriedades
+        #region Properties
         private int baudRate;
         public int BaudRate() { return baudRate; }
         private void BaudRate(int value) { baudRate = value; }
         #endregion
-        #region Propriedades
+        #region Properties
         private string parity;
         public string Parity() { return parity; }
         private void Parity(string value) { parity = value; }
         #endregion
-        #region Propriedades
+        #region Properties
         private string version;
         public string Version() { return version; }
         private void Version(string value) { version = value; }
         #endregion
-        #region Propriedades
+        #region Properties
         private string portName;
         public string PortName() { return portName; }
         private void PortName(string value) { portName = value; }
         #endregion
 
-        #region Métodos Construtores
+        #region Constructors
         /// <summary>
         /// Failure form, in which only the base exception is set.
         /// </summary>

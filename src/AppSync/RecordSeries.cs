@@ -5,7 +5,7 @@ namespace App.Sync
 {
     public class RecordSeries
     {
-        #region Propriedades
+        #region Properties
         private int count;
         public int Count() { return count; }
         private void Count(int value) { count = value; }
@@ -42,7 +42,7 @@ namespace App.Sync
         private void GroupSize(int value) { groupSize = value; }
         #endregion
 
-        #region Construtoras
+        #region Constructors
         public RecordSeries(int total, List<Reading> readings, bool start, bool end, bool flag, bool stable)
         {
             Count(total);
@@ -58,7 +58,7 @@ namespace App.Sync
         }
         #endregion
 
-        #region Métodos Privados
+        #region Private Methods
         /// <summary>Marks as repeated the runs of equal readings longer than the limit</summary>
         private void MarkRepeatedRecords()
         {

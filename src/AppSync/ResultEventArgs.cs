@@ -5,7 +5,7 @@ namespace App.Sync
     /// <summary>Event that carries an exception or the result of reading the frames</summary>
     public class ResultEventArgs : FaultEventArgs 
     {
-        #region Propriedades
+        #region Properties
         private SegmentBuilder result;
         /// <summary>
         /// Returns the downloaded batch; Error gives the exception.
@@ -14,7 +14,7 @@ namespace App.Sync
         private void Result(SegmentBuilder value) { result = value; }
         #endregion
 
-        #region Métodos Construtores
+        #region Constructors
         public ResultEventArgs(Exception exception) : base(exception) { }
         public ResultEventArgs(SegmentBuilder value) 
         {

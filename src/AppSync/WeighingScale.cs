@@ -11,7 +11,7 @@ namespace App.Sync
     /// </summary>
     public class WeighingScale
     {
-        #region Eventos
+        #region Events
         /// <summary>
         /// Handlers are combined by hand, and the Raise methods below invoke them only when at
         /// least one is attached.
@@ -41,7 +41,7 @@ namespace App.Sync
         public void RemoveCounterRead(EventHandler<FaultEventArgs> handler) { counterRead = (EventHandler<FaultEventArgs>)Delegate.Remove(counterRead, handler); }
         #endregion
 
-        #region Propriedades
+        #region Properties
         private string unit;
         public string Unit() { return unit; }
         private void Unit(string value) { unit = value; }
@@ -51,7 +51,7 @@ namespace App.Sync
         private void BaudRate(int value) { baudRate = value; }
         #endregion
 
-        #region Propriedades
+        #region Properties
 
         /// <summary>
         /// Every command first talks at this rate. The rate the device reports is applied only
@@ -66,17 +66,17 @@ namespace App.Sync
         private DateTime date;
         private uint counter;
 
-        #region Comandos
+        #region Commands
         private PollingSession session;
         #endregion
 
-        #region Propriedades Comandos
+        #region Command Properties
         private string mode;
         public string Mode() { return mode; }
         private void Mode(string value) { mode = value; }
         #endregion
 
-        #region Propriedades Comandos
+        #region Command Properties
         private string parity;
         public string Parity() { return parity; }
         private void Parity(string value) { parity = value; }
@@ -86,25 +86,25 @@ namespace App.Sync
         private void Version(string value) { version = value; }
         #endregion
 
-        #region Propriedades Comandos
+        #region Command Properties
         /// <summary>Whether the connection is open or has not been made yet</summary>
         public bool IsReady() { return (connected ? port.IsOpen : true); }
         #endregion
 
-        #region Propriedades Comandos
+        #region Command Properties
         private string portName;
         public string PortName() { return portName; }
         private void PortName(string value) { portName = value; }
         #endregion
 
-        #region Propriedades Comandos
+        #region Command Properties
         private SegmentBuilder lastBatch;
         public SegmentBuilder LastBatch() { return lastBatch; }
         private void LastBatch(SegmentBuilder value) { lastBatch = value; }
         #endregion
         #endregion
 
-        #region Metodos Construtores
+        #region Constructors
         /// <summary>
         /// The port is created here but not opened, so Connect must run before any command.
         /// </summary>
@@ -116,7 +116,7 @@ namespace App.Sync
         }
         #endregion
 
-        #region Métodos Públicos - Interface de sinais
+        #region Public Methods - Signal Interface
         /// <summary>
         /// Returns true if the port was already open or opens now. Any exception from Open yields
         /// false and leaves the connected flag unchanged. Once connected is set, IsReady follows
@@ -125,7 +125,7 @@ namespace App.Sync
         public bool Connect() { var opened = true; if (!port.IsOpen) { try { port.Open(); } catch (Exception) { opened = false; } } if (opened) connected = true; return opened; }
         #endregion
 
-        #region Métodos Públicos - Comandos
+        #region Public Methods - Commands
         public void Reset() { throw new NotSupportedException(); }
         /// <summary>
         /// Download sequence: read the configuration, switch to the reported rate, poll all frames,
@@ -144,7 +144,7 @@ namespace App.Sync
         public void SetCounter(uint value) { port.BaudRate = DefaultBaudRate; counter = value; var reader = new StatusReader(port); reader.AddUpdatedHandler(new EventHandler<ReadingEventArgs>(OnStatusReadForCounter)); reader.Start(); }
         #endregion
 
-        #region Métodos Privados
+        #region Private Methods
         /// <summary>
         /// A port error stops any running download, and the frames gathered so far stay available
         /// through LastBatch.
